@@ -1,0 +1,16 @@
+Friend Class Application
+    Inherits Global.System.Windows.Application
+
+    Public Sub New()
+    End Sub
+
+    ''' <summary>
+    ''' Builds a new AssemblyInfo for the executing assembly on every read.
+    ''' </summary>
+    Friend ReadOnly Property Info() As Global.Microsoft.VisualBasic.ApplicationServices.AssemblyInfo
+        <Global.System.Diagnostics.DebuggerHidden()>
+        Get
+            Return New Global.Microsoft.VisualBasic.ApplicationServices.AssemblyInfo(Global.System.Reflection.Assembly.GetExecutingAssembly())
+        End Get
+    End Property
+End Class
