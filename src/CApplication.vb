@@ -2649,7 +2649,7 @@ Public Class CApplication
 
                 .recessType(1) = mHex.rear_TS.aRecessType(1)
                 .recessGaskOD(1).OD = CF(mHex.rear_TS.aRecessOuterDia(1))
-                .recessGaskOD(1).tks = CF(mHex.rear_TS.recessOuterDepth(1))
+                .recessGaskOD(1).tks = CF(mHex.rear_TS.aRecessOuterDepth(1))
                 .recessGaskID(1).OD = CF(mHex.rear_TS.aRecessInnerDia(1))
                 .recessGaskID(1).tks = CF(mHex.rear_TS.aRecessInnerDepth(1))
                 If gExchanger.RearHeadType <> eREARHEADTYPE.TEMA_N_REAR Then

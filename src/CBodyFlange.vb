@@ -36,7 +36,7 @@ Friend Class CBodyFlange
                 End If
                 ' give the hub a radius if it doesn't have one
                 Select Case .Type
-                    Case eBODYFLANGETYPE.FLANGE_HUBBED, eBODYFLANGETYPE.FLANGE_LAP_HUBBED
+                    Case eBODYFLANGETYPE.BF_HUB_F5, eBODYFLANGETYPE.BF_HUB_F6
                         If .CornerR <= 0 Then
                             ' Values are in cm, so this gives a 2 mm corner radius.
                             SetModelParam("CornerR", 0.2)

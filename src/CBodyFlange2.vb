@@ -88,7 +88,7 @@ Friend Class CBodyFlange2
 			' Hub and corner parameters are set only for weld-neck and clipping flanges; other
 			' types keep the template values.
 			FType = mFlange.Type
-			If FType = eBODYFLANGETYPE.BODYFLANGE_WELDNECK Or FType = eBODYFLANGETYPE.BODYFLANGE_CLIPPING Then
+			If FType = eBODYFLANGETYPE.BF_HUB_F5 Or FType = eBODYFLANGETYPE.BF_HUB_F6 Then
 				If mFlange.CornerR <= 0 Then
 					paramName = "CornerR"
 					paramValue = 0.2

@@ -31,17 +31,17 @@ End Structure
 
 Public Structure tagNOZZLEPAD
     Public Pad As tagNOZZLE
-    Public Body As tagFRUSTUM
+    Public Body As tagKETTLEREDUCER
 End Structure
 
 Public Structure tagFRUSTUMPAD
     Public Pad As tagNOZZLE
-    Public Body As tagFRUSTUM
+    Public Body As tagKETTLEREDUCER
 End Structure
 
 Public Structure tagDOMEPAD
     Public Pad As tagNOZZLE
-    Public Body As tagDOME
+    Public Body As tagNOZZLEDOME
 End Structure
 
 Public Structure tagBELT

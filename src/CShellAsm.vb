@@ -69,7 +69,7 @@ Friend Class CShellAsm
                             End If
                             ' Saddle 1 is placed with 180 instead of 0 unless the saddle is
                             ' horizontal upright. Saddles 2 to 4 always use 0.
-                            If mShell.Saddle.Type <> eSADDLETYPE.HORIZONTALUPRIGHT Then
+                            If mShell.Saddle.Type <> eSUPPORTTYPE.SUPPORT_HORI Then
                                 partInfos.Add(myDrawing.GetFilename(rNode), rNode.Text, mShell.Saddle.Posi(0).Dist, mShell.Saddle.Posi(0).YOff, 180, 0, "", "")
                             Else
                                 partInfos.Add(myDrawing.GetFilename(rNode), rNode.Text, mShell.Saddle.Posi(0).Dist, mShell.Saddle.Posi(0).YOff, 0, 0, "", "")

@@ -81,13 +81,6 @@ Public Enum eEXPJTYPE
     BELLOWTYPE = 3
 End Enum
 ''' <summary>
-''' Zero-based, so an unset field reads as CREATE_FLANGE.
-''' </summary>
-Public Enum eFLANGECREATION
-    CREATE_FLANGE = 0
-    CREATE_LAPJOINTRING = 1
-End Enum
-''' <summary>
 ''' Values do not follow letter order (D is 5, after N), so range or order checks must use the
 ''' numbers.
 ''' </summary>
@@ -107,18 +100,13 @@ Public Enum eHEADCOVERTYPE
     COVER_CONE = 6
     COVER_ELBOW = 7
     COVER_DISHED = 8
+    COVER_FORGEBLIND = 9
     COVER_FLATWITHCYLINDER = 10
     COVER_KLUPPER = 11
     COVER_KORBBOGEN = 12
 End Enum
-''' <summary>
-''' Zero-based, so an unset field reads as CREATE_NOZZLE.
-''' </summary>
-Public Enum eNOZZLECREATION
-    CREATE_NOZZLE = 0
-    CREATE_DOME = 1
-    CREATE_NOZZLE_PAD = 2
-    CREATE_DOME_PAD = 3
+Public Enum eLOCATION
+    TANGENTLINE = 1
 End Enum
 ''' <summary>
 ''' NONE is 0, so a default-initialized direction is NONE.

@@ -52,14 +52,14 @@ Friend Class CHeadCover
 		
 		Select Case mHeadCover.Type
 
-			Case eHEADCOVERTYPE.COVER_BOLTED_FLAT
+			Case eHEADCOVERTYPE.COVER_BOLTED
 				CreateBoltedCover(True)
 
-			Case eHEADCOVERTYPE.COVER_BOLTED_ELLIP
+			Case eHEADCOVERTYPE.COVER_FLAT
 
 				CreateBoltedCover(False)
 
-			Case eHEADCOVERTYPE.COVER_CONICAL
+			Case eHEADCOVERTYPE.COVER_CONE
 
 				mParams = mInvDoc.ComponentDefinition.Parameters.ModelParameters
 				SetModelParam("OD", oObj.OD)
@@ -78,7 +78,7 @@ Friend Class CHeadCover
 
 			' No parameters are set for this type. The template is only updated, cut for nozzles
 			' and saved.
-			Case eHEADCOVERTYPE.COVER_ENGLBLIND
+			Case eHEADCOVERTYPE.COVER_ELBOW
 
 
 			Case eHEADCOVERTYPE.COVER_FORGEBLIND
@@ -89,7 +89,7 @@ Friend Class CHeadCover
 				SetModelParam("Tks", oObj.tks)
 
 
-			Case eHEADCOVERTYPE.COVER_INTERNALSPHERICAL
+			Case eHEADCOVERTYPE.COVER_FLATWITHCYLINDER
 
 				CreateBoltedCover(False)
 
@@ -212,7 +212,7 @@ Friend Class CHeadCover
 				End If
 			End If
 			
-			' Elliptical and internal-spherical covers reuse the disc and recess steps but get no
+			' Flat and flat-with-cylinder covers reuse the disc and recess steps but get no
 			' bolt holes.
 			If IsBolted = True Then
 				
@@ -377,7 +377,7 @@ Friend Class CHeadCover
 				param1.Eccen = .Eccentricity
 				param1.Orienti = .Orient
 				param1.Posi = .PosiOnCyl
-				If .CoverType = eHEADCOVERTYPE.COVER_CONICAL Then param1.CoverDepth = .ConeHeadLength Else param1.CoverDepth = .CoverOD + .CoverCylLength
+				If .CoverType = eHEADCOVERTYPE.COVER_CONE Then param1.CoverDepth = .ConeHeadLength Else param1.CoverDepth = .CoverOD + .CoverCylLength
 				param1.Rotation = .Posi.Rotation
 				' When the dome is wider than the nozzle, the hole takes the dome bore instead.
 				' For example, a dome with OD 30 and tks 1 gives 28.
@@ -444,7 +444,7 @@ Public Class CHoleOnCover
 	Private mTG As TransientGeometry
 	Private mCompDef As PartComponentDefinition
 
-    Public Sub Create(ByRef param As ParameterForCreate) Implements DORLAZAInterfacesVB.IInventor.Create
+    Public Sub Create(ByRef param As ParameterForCreate) Implements IInventor.Create
         Dim oDoc As PartDocument
         oDoc = param.InvPartDocument
         Dim Eccen As Double
@@ -586,7 +586,7 @@ Friend Class CHoleOnCylinder
 	Private mTG As TransientGeometry
 	Private mCompDef As PartComponentDefinition
 
-    Public Sub Create(ByRef param As ParameterForCreate) Implements DORLAZAInterfacesVB.IInventor.Create
+    Public Sub Create(ByRef param As ParameterForCreate) Implements IInventor.Create
         Dim oDoc As PartDocument
         oDoc = param.InvPartDocument
         Dim Eccen As Double
