@@ -537,16 +537,16 @@ Public Class CPartInfos
 
         If TypeOf vntIndexKey Is Integer Then
             ' An Integer is a position starting at 0. A position out of range throws.
-            mCol.Remove(mCol.Item(CInt(vntIndexKey)))
-            mColKey.Remove(mColKey.Item(CInt(vntIndexKey)))
+            mCol.RemoveAt(CInt(vntIndexKey))
+            mColKey.RemoveAt(CInt(vntIndexKey))
         ElseIf TypeOf vntIndexKey Is String Then
             Dim i As Integer
             ' Walking backward lets every part with this key be removed without shifting the
             ' positions still to be checked.
             For i = mColKey.Count - 1 To 0 Step -1
                 If mColKey.Item(i) = vntIndexKey.ToString Then
-                    mCol.Remove(mCol.Item(i))
-                    mColKey.Remove(mColKey.Item(i))
+                    mCol.RemoveAt(i)
+                    mColKey.RemoveAt(i)
                 End If
             Next i
 
