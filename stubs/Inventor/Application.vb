@@ -90,7 +90,6 @@ Public MustInherit Class Document
     Public ReadOnly Property UnitsOfMeasure As New UnitsOfMeasure
     Public ReadOnly Property Views As New Views
     Public ReadOnly Property FileSaveCounter As Integer
-    Public ReadOnly Property FullFileName As String = ""
 
     Friend Sub New(ByVal App As Application, ByVal Template As String, ByVal Visible As Boolean)
         Parent = App
@@ -107,7 +106,7 @@ Public MustInherit Class Document
 
     ''' <summary>
     ''' Writes the document's template, units, parameters, features and occurrences, one to a line.
-    ''' A copy leaves the document's own name and save count as they are.
+    ''' A copy leaves the document's save count as it is.
     ''' </summary>
     Public Sub SaveAs(ByVal FileName As String, ByVal SaveCopyAs As Boolean)
         Dim lines As New List(Of String) From {
@@ -115,10 +114,7 @@ Public MustInherit Class Document
             "length units " & UnitsOfMeasure.LengthUnits.ToString()}
         Describe(lines)
         System.IO.File.WriteAllLines(FileName, lines)
-        If Not SaveCopyAs Then
-            _FullFileName = FileName
-            _FileSaveCounter += 1
-        End If
+        If Not SaveCopyAs Then _FileSaveCounter += 1
     End Sub
 
     ''' <summary>

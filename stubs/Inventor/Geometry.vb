@@ -34,26 +34,19 @@ Public Class TransientGeometry
 End Class
 
 Public Class Point2d
-    Public Property X As Double
-    Public Property Y As Double
+    Friend X, Y As Double
 End Class
 
 Public Class Point
-    Public Property X As Double
-    Public Property Y As Double
-    Public Property Z As Double
+    Friend X, Y, Z As Double
 End Class
 
 Public Class Vector
-    Public Property X As Double
-    Public Property Y As Double
-    Public Property Z As Double
+    Friend X, Y, Z As Double
 End Class
 
 Public Class UnitVector
-    Public Property X As Double
-    Public Property Y As Double
-    Public Property Z As Double
+    Friend X, Y, Z As Double
 End Class
 
 ''' <summary>
