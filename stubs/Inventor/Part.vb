@@ -60,41 +60,30 @@ Public Class UserParameter
     Inherits Parameter
 End Class
 
-Public MustInherit Class ParameterList
+''' <summary>
+''' Parameters by name; one comes into being the first time its name is used.
+''' </summary>
+Public MustInherit Class ParameterList(Of T As {Parameter, New})
     Friend ReadOnly Items As New List(Of Parameter)
 
-    ''' <summary>
-    ''' The parameter of that name, made the first time the name is used.
-    ''' </summary>
-    Protected Function Find(ByVal Name As String, ByVal MakeNew As Func(Of Parameter)) As Parameter
-        For Each p As Parameter In Items
-            If p.Name = Name Then Return p
-        Next
-        Dim added As Parameter = MakeNew()
-        added.Name = Name
-        Items.Add(added)
-        Return added
-    End Function
+    Default Public ReadOnly Property Item(ByVal Name As String) As T
+        Get
+            For Each p As Parameter In Items
+                If p.Name = Name Then Return p
+            Next
+            Dim added As New T With {.Name = Name}
+            Items.Add(added)
+            Return added
+        End Get
+    End Property
 End Class
 
 Public Class ModelParameters
-    Inherits ParameterList
-
-    Default Public ReadOnly Property Item(ByVal Name As String) As ModelParameter
-        Get
-            Return Find(Name, Function() New ModelParameter)
-        End Get
-    End Property
+    Inherits ParameterList(Of ModelParameter)
 End Class
 
 Public Class UserParameters
-    Inherits ParameterList
-
-    Default Public ReadOnly Property Item(ByVal Name As String) As UserParameter
-        Get
-            Return Find(Name, Function() New UserParameter)
-        End Get
-    End Property
+    Inherits ParameterList(Of UserParameter)
 End Class
 
 ''' <summary>
