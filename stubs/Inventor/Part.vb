@@ -325,41 +325,42 @@ Public Class PartFeatures
     Public ReadOnly Property RevolveFeatures As RevolveFeatures
 
     Public Sub New()
-        ExtrudeFeatures = New ExtrudeFeatures(Items)
-        RevolveFeatures = New RevolveFeatures(Items)
+        ExtrudeFeatures = New ExtrudeFeatures With {.All = Items}
+        RevolveFeatures = New RevolveFeatures With {.All = Items}
     End Sub
 End Class
 
-Public Class ExtrudeFeatures
-    Private ReadOnly mAll As List(Of PartFeature)
+''' <summary>
+''' One kind of feature; all kinds are kept in the part's one list, in the order they are made.
+''' </summary>
+Public MustInherit Class FeatureList
+    Friend All As List(Of PartFeature)
 
-    Friend Sub New(ByVal All As List(Of PartFeature))
-        mAll = All
-    End Sub
+    Protected Function Keep(Of T As PartFeature)(ByVal Feature As T, ByVal NamePrefix As String, ByVal Description As String) As T
+        Feature.Name = NamePrefix & (All.Count + 1)
+        Feature.Description = Description
+        All.Add(Feature)
+        Return Feature
+    End Function
+End Class
+
+Public Class ExtrudeFeatures
+    Inherits FeatureList
 
     Public Function AddByDistanceExtent(ByVal Profile As Profile, ByVal Distance As Object,
                                         ByVal ExtentDirection As PartFeatureExtentDirectionEnum,
                                         ByVal Operation As PartFeatureOperationEnum,
                                         Optional ByVal TaperAngle As Object = Nothing) As ExtrudeFeature
-        Dim oFeature As New ExtrudeFeature With {.Name = "Extrusion" & (mAll.Count + 1)}
-        oFeature.Description = String.Format(Globalization.CultureInfo.InvariantCulture, "extrude {0} {1} {2} of {3}",
-                                             Operation, ExtentDirection, Distance, Profile.Sketch.Describe())
-        mAll.Add(oFeature)
-        Return oFeature
+        Return Keep(New ExtrudeFeature, "Extrusion",
+                    String.Format(Globalization.CultureInfo.InvariantCulture, "extrude {0} {1} {2} of {3}",
+                                  Operation, ExtentDirection, Distance, Profile.Sketch.Describe()))
     End Function
 End Class
 
 Public Class RevolveFeatures
-    Private ReadOnly mAll As List(Of PartFeature)
-
-    Friend Sub New(ByVal All As List(Of PartFeature))
-        mAll = All
-    End Sub
+    Inherits FeatureList
 
     Public Function AddFull(ByVal Profile As Profile, ByVal AxisEntity As Object, ByVal Operation As PartFeatureOperationEnum) As RevolveFeature
-        Dim oFeature As New RevolveFeature With {.Name = "Revolution" & (mAll.Count + 1)}
-        oFeature.Description = String.Format("revolve {0} full turn of {1}", Operation, Profile.Sketch.Describe())
-        mAll.Add(oFeature)
-        Return oFeature
+        Return Keep(New RevolveFeature, "Revolution", String.Format("revolve {0} full turn of {1}", Operation, Profile.Sketch.Describe()))
     End Function
 End Class
