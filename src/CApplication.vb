@@ -10,7 +10,7 @@ Public Class CApplication
     ' node names and titles
     Const TITLE_EXASM As String = "Exchanger assembly, exchanger.iam"
     Const TITLE_FHASM As String = "Front head assembly, front head.iam"
-    Const TITLE_FHBACKFLANGE As String = "FHBackFlange"
+    Const TITLE_FHBACKFLANGE As String = "Backing flange at tubesheet, front head backing flange at tubesheet.ipt"
     Const TITLE_FHTSFLANGE As String = "Body flange at tubesheet, front head flange at tubesheet.ipt"
     Const TITLE_FHCYLINDER As String = "Head cylinder, front head cylinder.ipt"
     Const TITLE_FHCOVERFLANGE As String = "Body flange at cover, front head flange at cover.ipt"
