@@ -2291,6 +2291,7 @@ Public Class CApplication
                         ' of the kettle, so the kettle gets the shell length minus two of each.
                         ' Other rear heads have them at the front only.
                         gExchanger.Shell.Cylinder.Cylinder2 = gExchanger.Shell.Cylinder.Cylinder1
+                        gExchanger.Shell.Cylinder.Cylinder2.Initialize()
                         gExchanger.Shell.Cylinder.Reducer2 = gExchanger.Shell.Cylinder.Reducer1
                         tmpLen = newShellLen - 2 * (gExchanger.Shell.Cylinder.Cylinder1.length + ReducerLen)
                     Case Else
