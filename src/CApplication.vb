@@ -2147,6 +2147,7 @@ Public Class CApplication
             mCF = 0.1
         End If
 
+        gExchanger = New tagExchanger
         gExchanger.Uom = mUom
         ' Initialize runs after Uom is set. Every later step of the mapping reads the three types
         ' set below.
