@@ -58,14 +58,14 @@ Friend Class CBodyFlange
                 SetModelParam("BoltOD", .OD)
                 SetModelParam("BoltNum", .num)
                 SetModelParam("BoltCircleR", .CircleDia / 2)
-                ' Half the angle between bolts, in radians. Example: 8 bolts gives 22.5° = 0.3927.
-                ' Asin returns NaN above 1, which happens for 1 to 3 bolts; zero bolts gives
-                ' Infinity.
+                ' Half the angle between bolts, in radians. Example: 8 bolts gives 22.5° = 0.3927,
+                ' and the half chord between two bolts is Sin(0.3927) times the radius. Zero bolts
+                ' gives NaN.
                 Dim BoltAcrossDeg As Double = 360 / (.num * 2) * Math.PI / 180
                 Dim BoltR As Double = .CircleDia / 2
                 ' if only one bolt, it will make a mess up.
                 Dim BoltSideL As Double = 0.0
-                BoltSideL = System.Math.Asin(BoltAcrossDeg) * BoltR
+                BoltSideL = System.Math.Sin(BoltAcrossDeg) * BoltR
                 SetModelParam("SideAcrossAngleLength", BoltSideL)
             End With
 
