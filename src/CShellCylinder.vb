@@ -35,6 +35,11 @@ Friend Class CShellCylinder
                 mCylinder = CylInd.Cylinder2
             Case eSHELLCYLINDERTYPE.SHELL_KETTLE
                 mCylinder = CylInd.Kettle
+            ' A reducer takes its own length and carries no nozzles.
+            Case eSHELLCYLINDERTYPE.SHELL_REDUCER1
+                mCylinder = New tagCYLINDER With {.length = CylInd.Reducer1.length, .NozzNum = New Short(9) {}}
+            Case eSHELLCYLINDERTYPE.SHELL_REDUCER2
+                mCylinder = New tagCYLINDER With {.length = CylInd.Reducer2.length, .NozzNum = New Short(9) {}}
         End Select
 
         ' A length of zero or less means the part is absent, so nothing is created or saved.
