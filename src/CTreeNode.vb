@@ -96,10 +96,11 @@ Public Class CTreeNode
         End Get
         <DebuggerStepThrough>
         Set(value As String)
-            If _title <> value Then
+            Dim boolRaise As Boolean = _title <> value
+            _title = value
+            If boolRaise Then
                 Me.NotifyPropertyChanged("Title")
             End If
-            _title = value
         End Set
     End Property
 
@@ -215,8 +216,8 @@ Public Class CTreeNode
 
         End If
         ' A bundle node whose text names bundle.iam or bundle.ipt stays unselected, whatever
-        ' the flag.
-        If _text.Contains("Bundle") And (_text.Contains("bundle.iam") Or _text.Contains("bundle.ipt")) Then
+        ' the flag. A node with no text is not a bundle.
+        If _text IsNot Nothing AndAlso (_text.Contains("Bundle") And (_text.Contains("bundle.iam") Or _text.Contains("bundle.ipt"))) Then
             Me.IsSelected = False
         End If
 

@@ -42,6 +42,14 @@ Public Class TreeTests
         ' A selection deep in the tree is seen from the root.
         root.GetTreeNodeByName("BAFFLESOPT").IsSelected = True
         Assert.True(root.IsExistedSelected())
+
+        ' A node with no text, above the tree, is selected like any other and the pass goes on.
+        Dim bare As New CTreeNode With {.Name = "TOP"}
+        bare.Children.Add(BuildTree())
+        bare.SelectAllButTubes(True)
+        Assert.True(bare.IsSelected)
+        Assert.True(bare.GetTreeNodeByName("FRONTTS").IsSelected)
+        Assert.False(bare.GetTreeNodeByName("BUNDLE").IsSelected)
     End Sub
 
     <Fact>
@@ -55,6 +63,13 @@ Public Class TreeTests
         ' A bundle relabelled this way is still left out by "Select all but tubes".
         root.SelectAllButTubes(True)
         Assert.False(root.GetTreeNodeByName("BUNDLE").IsSelected)
+
+        ' A view told of a new title reads the new one.
+        Dim node As CTreeNode = root.GetTreeNodeByName("FRONTTS")
+        Dim seen As String = Nothing
+        AddHandler node.PropertyChanged, Sub(sender, e) seen = node.Title
+        node.Title = "Rear tubesheet, rear tubesheet.ipt"
+        Assert.Equal("Rear tubesheet, rear tubesheet.ipt", seen)
     End Sub
 
     <Fact>
