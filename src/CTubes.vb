@@ -12,6 +12,8 @@ Friend Class CTubes : Implements IInventor
     Dim nCount As Integer
     Dim mAsmDoc As Inventor.AssemblyDocument
     Dim mTubeFiles As Collection
+    ' The U-tube parts saved in this run, keyed by file name.
+    Dim mUTubeFiles As Collection
 
    
     Public Sub Create(ByRef param As ParameterForCreate) Implements IInventor.Create
@@ -25,6 +27,7 @@ Friend Class CTubes : Implements IInventor
         ' file name is built from this. A name shorter than four characters makes Left throw.
         mDocName = Left(sFilename, Len(sFilename) - 4)
         mTubeFiles = New Collection
+        mUTubeFiles = New Collection
         ' Used only in the progress text.
         nTubes = CreateModel.GetNumOfTubes
         nCount = 0
@@ -95,10 +98,11 @@ Friend Class CTubes : Implements IInventor
 
         sTubeFilename = mDocName & " UTube " & CInt(gExchanger.Tubes.Length * 10) & "X" & CInt(BendInMM) & ".ipt"
 
-        ' An existing file with the same name is reused as is, and no parameters are reapplied.
-        ' The name holds length × 10 and the bend rounded to whole mm, e.g. length 300 and bend
-        ' 90.4 give "UTube 3000X90".
-        If Dir(sTubeFilename, FileAttribute.Normal) <> "" Then
+        ' A part saved earlier in this run under the same name is reused as is; a file left by an
+        ' earlier run is made again, since the tube diameters may have changed since. The name
+        ' holds length × 10 and the bend rounded to whole mm, e.g. length 300 and bend 90.4 give
+        ' "UTube 3000X90".
+        If mUTubeFiles.Contains(sTubeFilename) Then
             Return sTubeFilename
         End If
 
@@ -119,6 +123,7 @@ Friend Class CTubes : Implements IInventor
         oTubeDoc.Update()
 
         mInv.SaveDoc(oTubeDoc, sTubeFilename, False, False)
+        mUTubeFiles.Add(sTubeFilename, sTubeFilename)
         oTubeDoc = Nothing
 
         Return sTubeFilename
