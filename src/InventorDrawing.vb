@@ -485,7 +485,7 @@ Partial Public Class InventorDrawing
                 Exit Sub
             End If
 
-            Call Me.ParseFilename(mFilename, "SA")
+            Call Me.ParseFilename(sFileName, "SA")
 
             hex = New ATVBEXStructure.engExchanger
             hex.BexFilename = sFileName
