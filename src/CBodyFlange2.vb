@@ -126,13 +126,12 @@ Friend Class CBodyFlange2
 				paramValue = .CircleDia / 2
 				SetModelParam(paramName, paramValue)
 
-				' Example: 8 bolts on a 50 diameter circle gives 22.5 degrees = 0.3927, Asin =
-				' 0.4036, times radius 25 = 10.09. With fewer than 4 bolts the Asin argument
-				' exceeds 1 and the result is NaN.
+				' Example: 8 bolts on a 50 diameter circle gives 22.5 degrees = 0.3927, Sin =
+				' 0.3827, times radius 25 = 9.57, half the chord between two bolts.
 				Area = 360 / (.num * 2.0#) * Math.PI / 180
 				TS_OD = .CircleDia / 2
 				TS_ID = 0
-				TS_ID = Math.Asin(Area) * TS_OD
+				TS_ID = Math.Sin(Area) * TS_OD
 				paramName = "SideAcrossAngleLength"
 				SetModelParam(paramName, TS_ID)
 			End With

@@ -203,7 +203,7 @@ Friend Class CNozzle2
                             HalfPitchAngle = (360 / (.num * 2)) * Math.PI / 180
                             Dim R As Double = .CircleDia / 2
                             Dim Tmp As Double = 0
-                            Tmp = Asin(HalfPitchAngle) * R
+                            Tmp = Sin(HalfPitchAngle) * R
                             SetParam(mParams, "SideAcrossAngleLength", Tmp)
                         End If
 
@@ -291,7 +291,7 @@ Friend Class CNozzle2
                             HalfPitchAngle = (360 / (.num * 2)) * Math.PI / 180
                             Dim R As Double = .CircleDia / 2
                             Dim Tmp As Double = 0
-                            Tmp = Asin(HalfPitchAngle) * R
+                            Tmp = Sin(HalfPitchAngle) * R
                             SetParam(mParams, "SideAcrossAngleLength", Tmp)
                         End If
 
