@@ -143,9 +143,9 @@ Friend Class CNozzle2
                         Case eDOMETYPE.DOME_CONE
                             mParams.Item("ConicalAngle").Units = "deg"
                             If Nozz.Dome.ConicalAngle > 0 Then
-                                mParams.Item("ConicalAngle").Value = Nozz.Dome.ConicalAngle
+                                mParams.Item("ConicalAngle").Value = Nozz.Dome.ConicalAngle * 3.14159265358979 / 180
                             Else
-                                mParams.Item("ConicalAngle").Value = 45
+                                mParams.Item("ConicalAngle").Value = 45 * 3.14159265358979 / 180
                             End If
                         Case eDOMETYPE.DOME_TORIS
                             SetParam(mParams, "DishOR", Nozz.Dome.DishR)
@@ -215,9 +215,9 @@ Friend Class CNozzle2
                         If Nozz.Dome.Type = eDOMETYPE.DOME_CONE Then
                             mParams.Item("ConicalAngle").Units = "deg"
                             If Nozz.Dome.ConicalAngle > 0 Then
-                                mParams.Item("ConicalAngle").Value = Nozz.Dome.ConicalAngle
+                                mParams.Item("ConicalAngle").Value = Nozz.Dome.ConicalAngle * 3.14159265358979 / 180
                             Else
-                                mParams.Item("ConicalAngle").Value = 45
+                                mParams.Item("ConicalAngle").Value = 45 * 3.14159265358979 / 180
                             End If
                         End If
                     End If
