@@ -24,7 +24,7 @@ Friend Class CBundleAsm
 			HomeForm = oInv.UIForm
 			Children = Node.Children
 			For Each xChild In Children
-				' A failure in one child is swallowed and the loop moves on. That part is not
+				' A failure in one child is shown and the loop moves on. That part is not
 				' recorded because Add follows Create.
 				Try
 					If xChild.IsSelected = True Then
@@ -112,7 +112,8 @@ Friend Class CBundleAsm
 							End If
 					End Select
 				Catch ex As Exception
-
+					' A cancelled run fails on purpose and is not reported node by node.
+					If Not HomeForm.BGWorker.CancellationPending Then MsgBox("Can not create " & xChild.Text & ": " & ex.GetBaseException().Message, MsgBoxStyle.Critical)
 				End Try
 
 			Next

@@ -28,8 +28,8 @@ Friend Class CHeadAsm
             Dim CFlangeCreator As IInventor = Factory.GetBodyFlange()
 
 
-            ' A failure on one child node is caught inside the loop, so the other nodes are still
-            ' handled.
+            ' A failure on one child node is caught inside the loop and shown, so the other nodes are
+            ' still handled.
             For Each node As CTreeNode In tsubnode.Children
                 Try
                     If node.IsSelected Then
@@ -94,6 +94,8 @@ Friend Class CHeadAsm
                             End If
                     End Select
                 Catch ex As Exception
+                    ' A cancelled run fails on purpose and is not reported node by node.
+                    If Not frm.BGWorker.CancellationPending Then MsgBox("Can not create " & node.Text & ": " & ex.GetBaseException().Message, MsgBoxStyle.Critical)
                 End Try
             Next
             ' All collected parts go into the assembly in one call, after the loop.

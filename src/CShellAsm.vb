@@ -38,8 +38,9 @@ Friend Class CShellAsm
             IEXPJA = GetExpj()
             ICYLA = GetShellCylinder()
             For Each rNode In tvNode.Children
-                ' A failure in one node is caught here so the remaining nodes are still processed.
-                ' Anything that node had not yet added to partInfos is left out of the assembly.
+                ' A failure in one node is caught and shown here so the remaining nodes are still
+                ' processed. Anything that node had not yet added to partInfos is left out of the
+                ' assembly.
                 Try
                     If rNode.IsSelected Then
                         ' Progress is reported only for parts that are actually rebuilt.
@@ -215,6 +216,8 @@ Friend Class CShellAsm
 ' Target of the jump for bellows joints. It sits inside the Try, so the GoTo stays legal.
 Continue_rNode:
                 Catch ex As Exception
+                    ' A cancelled run fails on purpose and is not reported node by node.
+                    If Not myDrawing.BGWorker.CancellationPending Then MsgBox("Can not create " & rNode.Text & ": " & ex.GetBaseException().Message, MsgBoxStyle.Critical)
                 End Try
             Next rNode
 
