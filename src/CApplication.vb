@@ -1125,11 +1125,12 @@ Public Class CApplication
             MsgBox("Start time: " & StartTime & vbNewLine & "End time:  " & EndTime)
         Catch ex As Exception
             ' Any failure closes the CAD application and still shows the times; the exception is
-            ' not passed on.
+            ' then passed on to the worker, whose completed handler reports it.
             mApp.Quit()
             Dim EndTime As String
             EndTime = DateTime.Now.ToString("T")
             MsgBox("Start time: " & StartTime & vbNewLine & "End time:  " & EndTime)
+            Throw New Exception("Encounter exception in CApplication.CreateExchanger() function", ex)
         End Try
     End Sub
     ''' <summary>

@@ -522,6 +522,10 @@ Partial Public Class InventorDrawing
     ''' <remarks></remarks>
     Private Sub mBGWork_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles mBGWork.RunWorkerCompleted
 
+        ' A failed run is reported; a cancelled one quit Inventor on purpose.
+        If e.Error IsNot Nothing AndAlso Not mBGWork.CancellationPending Then
+            MsgBox("Can not create the models: " & e.Error.GetBaseException().Message, MsgBoxStyle.Critical)
+        End If
         ' Unlocks the inputs and re-enables Create whatever the tree selection is.
         Call Me.ToggleButtonsOnRun(False)
 
