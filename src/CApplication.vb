@@ -406,7 +406,7 @@ Public Class CApplication
                                 .Posi.Dist = PartLen - SHOffset
                                 .Posi.Rotation = 0
                                 PartLen = PartLen + .length + gExchanger.Shell.Cylinder.Expj.flexLength
-                                .Dist = gExchanger.Shell.Cylinder.Cylinder1.Dist + gExchanger.Shell.Cylinder.Expj.flexLength
+                                .Dist = gExchanger.Shell.Cylinder.Cylinder1.Dist + gExchanger.Shell.Cylinder.Cylinder1.length + gExchanger.Shell.Cylinder.Expj.flexLength
                             End With
                         Else
                             PartLen = PartLen + gExchanger.Shell.Cylinder.Expj.flexLength
