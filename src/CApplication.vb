@@ -420,7 +420,7 @@ Public Class CApplication
                         nodCylB.Name = "SHELLCYL2"
                         nodCylB.Image = New BitmapImage(New System.Uri("/EvreRix;component/Resources/CYLINDER.bmp", System.UriKind.RelativeOrAbsolute))
                         nodeSHASM.Children.Add(nodCylB)
-                        .Posi.Dist = PartLen
+                        .Posi.Dist = PartLen - SHOffset
                         .Posi.Rotation = 0
                         PartLen = PartLen + .length
                         .Dist = gExchanger.Shell.Cylinder.Cylinder1.Dist + gExchanger.Shell.Cylinder.Cylinder1.length + gExchanger.Shell.Cylinder.Expj.length
