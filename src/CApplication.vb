@@ -2601,7 +2601,7 @@ Public Class CApplication
                 .CoverFlange.Bolts.CircleDia = CF(mHex.rear_head.cover_flange.Bolts.bolt_circle)
                 .CoverFlange.Bolts.num = mHex.rear_head.cover_flange.Bolts.num_bolt
                 .CoverFlange.Bolts.OD = CF(mHex.rear_head.cover_flange.Bolts.OD)
-                .CoverFlange.Bolts.HoleOD = CF(mHex.rear_head.cover_flange.Bolts.OD)
+                .CoverFlange.Bolts.HoleOD = CF(mHex.rear_head.cover_flange.Bolts.hole_OD)
             End If
             .CoverFlange.ringID = CF(mHex.rear_head.cover_flange.ringID)
             .CoverFlange.ringOD = CF(mHex.rear_head.cover_flange.ringOD)
