@@ -560,9 +560,10 @@ Partial Public Class InventorDrawing
 
     ''' <summary>
     ''' Closing the window also goes through CloseCleanUp, so closing during a run quits
-    ''' Inventor.
+    ''' Inventor. The clock stops with the window.
     ''' </summary>
     Private Sub btnExit_Click_1(sender As Object, e As ComponentModel.CancelEventArgs) Handles MyBase.Closing
+        mTimer.Stop()
         CloseCleanUp()
     End Sub
 
