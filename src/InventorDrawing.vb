@@ -645,6 +645,12 @@ Partial Public Class InventorDrawing
         ' Runs on the UI thread because mWorker was started from it, so controls can be used
         ' here.
         AddHandler mWorker.RunWorkerCompleted, Sub(rwsender, rwe)
+                                                   ' A dialog closed while Inventor was launching
+                                                   ' starts no run, and quits that Inventor.
+                                                   If Not IsVisible Then
+                                                       If Not IsNothing(InventorApp) Then InventorApp.Quit()
+                                                       Return
+                                                   End If
                                                    If IsNothing(InventorApp) Then
                                                        btnCreate.IsEnabled = True
                                                        Call Me.SetStatusBar(0, "")
