@@ -307,7 +307,7 @@ Friend Class CTubes : Implements IInventor
 
             For i = 0 To EndI
                 ''Create a copy of the tube
-                nCount = nCount + 2
+                nCount = nCount + 4
                 mInv.UIForm.BGWorker.ReportProgress(1, "Creating tube " & nCount & "/" & nTubes & "...")
                 oMatrix.SetTranslation(oTG.CreateVector(0, 0, dX), False)
                 oTubeDefs.Add(TubeFilename, oMatrix)
