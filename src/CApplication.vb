@@ -199,10 +199,7 @@ Public Class CApplication
         Return nod
     End Function
 
-    ''' <summary>
-    ''' This overload builds the shell assembly node, not a cover.
-    ''' </summary>
-    Private Function BuildFHCoverNode(ByRef nodeEXASM As CTreeNode, ByRef SHOffset As Double) As CTreeNode
+    Private Function BuildSHASMNode(ByRef nodeEXASM As CTreeNode, ByRef SHOffset As Double) As CTreeNode
         Dim nod As New CTreeNode
         nod.Text = TITLE_SHASM
         nod.Title = TITLE_SHASM
@@ -544,9 +541,9 @@ Public Class CApplication
     End Function
 
     ''' <summary>
-    ''' This overload builds the rest of the rear head after the backing flange.
+    ''' Builds the rest of the rear head after the backing flange.
     ''' </summary>
-    Private Sub BuildRHBackFlangeNode(ByRef nodeRHASM As CTreeNode, ByRef PartLen As Double, ByRef RHOffset As Double)
+    Private Sub BuildRHPartNodes(ByRef nodeRHASM As CTreeNode, ByRef PartLen As Double, ByRef RHOffset As Double)
         If Not IsFloatingHead() Then
             With gExchanger.RearHead.TSFlange
                 If .length > 0 Then
@@ -800,7 +797,7 @@ Public Class CApplication
         Return nod
     End Function
 
-    Private Sub BuildREARTSTNode(ByRef nodeBDASM As CTreeNode)
+    Private Sub BuildREARTSNode(ByRef nodeBDASM As CTreeNode)
         ' U rear heads get no rear tubesheet node.
         If gExchanger.RearHeadType <> eREARHEADTYPE.TEMA_U_REAR Then
             Dim nodRT As New CTreeNode
@@ -943,7 +940,7 @@ Public Class CApplication
     ''' </summary>
     Friend Sub BuildTreeView()
         ' Builds the tree in a fixed order. Each Build...Node call reads and advances the running
-        ' length in FHPartLength and writes Posi values into gExchanger that later steps and
+        ' length in PartLength and writes Posi values into gExchanger that later steps and
         ' CreateExchanger read.
         Dim nodE As CTreeNode
         Dim nodFH As CTreeNode
@@ -953,7 +950,7 @@ Public Class CApplication
         Dim nodBD As CTreeNode
         Dim nodFT As CTreeNode
         Dim nodBA As CTreeNode
-        Dim FHPartLength As Double
+        Dim PartLength As Double
         Dim FHOffset As Double
         Dim SHOffset As Double
         Dim RHOffset As Double
@@ -966,39 +963,39 @@ Public Class CApplication
         ' FHOffset is set by the back flange call from the TS flange recess depth, so that call
         ' must run first. The TS flange call then restarts the running length at its own extended
         ' length rather than adding to the back flange's.
-        BuildFrontHeadBackFlangeNode(nodFH, FHPartLength, FHOffset)
-        BuildFrontHeadTsFlangeNode(nodFH, FHPartLength, FHOffset)
-        BuildFHCylinderNode(nodFH, FHPartLength, FHOffset)
-        BuildFHCoverFlangeNode(nodFH, FHPartLength, FHOffset)
-        BuildFHCoverNode(nodFH, FHPartLength, FHOffset)
+        BuildFrontHeadBackFlangeNode(nodFH, PartLength, FHOffset)
+        BuildFrontHeadTsFlangeNode(nodFH, PartLength, FHOffset)
+        BuildFHCylinderNode(nodFH, PartLength, FHOffset)
+        BuildFHCoverFlangeNode(nodFH, PartLength, FHOffset)
+        BuildFHCoverNode(nodFH, PartLength, FHOffset)
         'build shell 
-        nodSH = BuildFHCoverNode(nodE, SHOffset)
+        nodSH = BuildSHASMNode(nodE, SHOffset)
         ' The shell front flange restarts the running length at 0.
-        BuildSFFlangeNode(nodSH, FHPartLength, SHOffset)
-        BuildShellCylinderNode(nodSH, FHPartLength, SHOffset)
-        BuildSRFlangeNode(nodSH, FHPartLength, SHOffset)
+        BuildSFFlangeNode(nodSH, PartLength, SHOffset)
+        BuildShellCylinderNode(nodSH, PartLength, SHOffset)
+        BuildSRFlangeNode(nodSH, PartLength, SHOffset)
         ' Saddles must follow the shell node, which sets Shell.Posi.Dist, the value subtracted
         ' from their positions.
         BuildSaddleNode(nodSH)
         'build rear head
-        FHPartLength = 0
-        ' flag stays True for U rear heads and floating heads, so only those get a shell cover.
-        Dim flag As Boolean = True
+        PartLength = 0
+        ' Only U rear heads and floating heads get a shell cover.
+        Dim HasShellCover As Boolean = True
         If gExchanger.RearHeadType <> eREARHEADTYPE.TEMA_U_REAR Then
             nodRH = BuildRHASMNode(nodE, RHOffset)
-            ' The first overload places the backing flange and restarts the length. The second
-            ' adds the tubesheet flange, cylinder, cover flange and cover, or, for floating heads,
-            ' the TS flange and cover.
-            BuildRHBackFlangeNode(nodRH, FHPartLength)
-            BuildRHBackFlangeNode(nodRH, FHPartLength, RHOffset)
+            ' BuildRHBackFlangeNode places the backing flange and restarts the length.
+            ' BuildRHPartNodes adds the tubesheet flange, cylinder, cover flange and cover, or, for
+            ' floating heads, the TS flange and cover.
+            BuildRHBackFlangeNode(nodRH, PartLength)
+            BuildRHPartNodes(nodRH, PartLength, RHOffset)
             If Not IsFloatingHead() Then
-                flag = False
+                HasShellCover = False
             End If
         End If
-        If flag Then
+        If HasShellCover Then
             'build shell cover
             nodSC = BuildShellCoverNode(nodE, SHCOvOffset)
-            BuildShellCoverNode(nodSC, FHPartLength, SHCOvOffset)
+            BuildShellCoverNode(nodSC, PartLength, SHCOvOffset)
         End If
         'build bundle details
         nodBD = BuildBDASMNode(nodE)
@@ -1007,7 +1004,7 @@ Public Class CApplication
         BuildBUNDLENode(nodBD)
         nodBA = BuildBAFFLESNode(nodBD)
         BuildBAFFLESOPTNode(nodBA)
-        BuildREARTSTNode(nodBD)
+        BuildREARTSNode(nodBD)
         'build bolts and nuts
         BuildBOLTSNode(nodE)
 
@@ -2981,7 +2978,7 @@ Public Class CApplication
         ' With mCF 0.1 an input of 500 becomes 50; with 2.54 an input of 10 becomes 25.4.
         Return mCF * x
     End Function
-    Private Function CmToMm(ByVal x As Double) As Double
+    Private Function MmToCm(ByVal x As Double) As Double
         Return 0.1 * x
     End Function
 
@@ -2989,7 +2986,7 @@ Public Class CApplication
         ' Tubesheet coordinates from "Tasc" are always scaled by 0.1, whatever units the exchanger
         ' uses; all other sources use CF.
         If AppName = "Tasc" Then
-            Return CmToMm(x)
+            Return MmToCm(x)
         Else
             Return CF(x)
         End If
