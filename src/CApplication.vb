@@ -1472,7 +1472,7 @@ Public Class CApplication
             oMatrix = oTG.CreateMatrix
             ' Converts degrees to radians about the Y axis through the origin: 180 gives pi. The
             ' translation is set afterwards, so the rotation does not move the offset.
-            oMatrix.SetToRotation((6.28318530717958 * Rot) / 360, oTG.CreateVector(0#, 1#, 0#), oTG.CreatePoint(0#, 0#, 0#))
+            oMatrix.SetToRotation((2 * DataType.PI * Rot) / 360, oTG.CreateVector(0#, 1#, 0#), oTG.CreatePoint(0#, 0#, 0#))
             oMatrix.SetTranslation(oTG.CreateVector(XOff, YOff, ZOff), False)
             oDef.Occurrences.Add(Filename, oMatrix)
         Catch ex As Exception
@@ -1498,7 +1498,7 @@ Public Class CApplication
         oMatrix = oTG.CreateMatrix
         '' Place the new component.
         If (RotY > 0) Then
-            oMatrix.SetToRotation((6.28318530717958 * RotY) / 360, oTG.CreateVector(0#, 1#, 0#), oTG.CreatePoint(0#, 0#, 0#))
+            oMatrix.SetToRotation((2 * DataType.PI * RotY) / 360, oTG.CreateVector(0#, 1#, 0#), oTG.CreatePoint(0#, 0#, 0#))
         End If
         oMatrix.SetTranslation(oTG.CreateVector(NewX, NewY, NewZ), False)
         NewCompoccurrence = oDef.Occurrences.Add(Filename, oMatrix)
@@ -1987,22 +1987,22 @@ Public Class CApplication
         ' degrees it gives Orient 90 and -20 * cos 100 = 3.47.
         If ang < 45 Or ang > 315 Then
             Noz.Orient = 0
-            Noz.Eccentricity = Noz.CylinderOD / 2 * Math.Sin(ang * 3.14159265358979 / 180)
+            Noz.Eccentricity = Noz.CylinderOD / 2 * Math.Sin(ang * DataType.PI / 180)
             Exit Sub
         End If
         If ang > 45 And ang < 135 Then
             Noz.Orient = 90
-            Noz.Eccentricity = -Noz.CylinderOD / 2 * Math.Cos(ang * 3.14159265358979 / 180)
+            Noz.Eccentricity = -Noz.CylinderOD / 2 * Math.Cos(ang * DataType.PI / 180)
             Exit Sub
         End If
         If ang > 135 And ang < 225 Then
             Noz.Orient = 180
-            Noz.Eccentricity = -Noz.CylinderOD / 2 * Math.Sin(ang * 3.14159265358979 / 180)
+            Noz.Eccentricity = -Noz.CylinderOD / 2 * Math.Sin(ang * DataType.PI / 180)
             Exit Sub
         End If
         If ang > 225 And ang < 315 Then
             Noz.Orient = 270
-            Noz.Eccentricity = Noz.CylinderOD / 2 * Math.Cos(ang * 3.14159265358979 / 180)
+            Noz.Eccentricity = Noz.CylinderOD / 2 * Math.Cos(ang * DataType.PI / 180)
             Exit Sub
         End If
     End Sub
@@ -2262,7 +2262,7 @@ Public Class CApplication
             Case eSHELLTYPE.TEMA_K_SHELL
                 ' Reducer length is the full diameter difference over the tangent of kettle_angle:
                 ' kettle OD 100 and shell OD 60 at 45 degrees give 40.
-                ReducerLen = (KettleOD - OD) / Math.Tan(mHex.Shell.kettle_angle * 3.14159265358979 / 180)
+                ReducerLen = (KettleOD - OD) / Math.Tan(mHex.Shell.kettle_angle * DataType.PI / 180)
                 With gExchanger.Shell.Cylinder.Cylinder1
                     .OD = OD
                     .ID = .OD - 2 * tks

@@ -195,8 +195,8 @@ Friend Class CBoltsAndNuts
 		Dim Spacing, SpacingAngle, BoltCirR As Double
 		' Example: 8 bolts gives a 45 degree pitch, with the first bolt at 112.5 degrees so the
 		' bolts straddle the vertical.
-		Spacing = 6.28318530717958 / intNum
-		SpacingAngle = 1.570796326794895 + Spacing / 2
+		Spacing = 2 * DataType.PI / intNum
+		SpacingAngle = DataType.PI / 2 + Spacing / 2
 		' Example: OD 2 gives 0.65625*1.8 = 1.18125, used as the axial offset of the bolt and nut.
 		BoltCirR = NutHeadTks * (Bolts.OD - 0.2)
 		Dim tg As Inventor.TransientGeometry
@@ -214,7 +214,7 @@ Friend Class CBoltsAndNuts
 
 				' SetToRotation resets the matrix each pass, turning the part axis onto X. Only
 				' the translation then changes for the bolt and its two nuts.
-				Matrix.SetToRotation(1.570796326794895, tg.CreateVector(0, 1, 0), tg.CreatePoint(0, 0, 0))
+				Matrix.SetToRotation(DataType.PI / 2, tg.CreateVector(0, 1, 0), tg.CreatePoint(0, 0, 0))
 				Matrix.SetTranslation(tg.CreateVector(ZShift + BoltCirR + 0.3, X, Y), False)
 				invDoc.Add(PartName, Matrix)
 				Matrix.SetTranslation(tg.CreateVector(ZShift - (BoltZ - BoltCirR - 0.6), X, Y), False)

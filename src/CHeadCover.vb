@@ -73,7 +73,7 @@ Friend Class CHeadCover
 				If oObj.ConicalAngle <= 0 Then
 					oObj.ConicalAngle = 45.0#
 				End If
-				mParams.Item("ConicalAngle").Value = oObj.ConicalAngle * 3.14159265358979 / 180
+				mParams.Item("ConicalAngle").Value = oObj.ConicalAngle * DataType.PI / 180
 				SetModelParam("ConeSmallOD", oObj.ConeSmallOD)
 
 			' No parameters are set for this type. The template is only updated, cut for nozzles
@@ -223,8 +223,8 @@ Friend Class CHeadCover
 				' Holes are spaced 2*pi/num apart, and the first is offset half a pitch from the
 				' vertical axis. For example, num 8 gives 45 degree spacing starting at 112.5
 				' degrees, so the holes straddle the axis.
-				angle = 6.28318530717958 / .num
-				devangle = 1.570796326794895 + (angle / 2)
+				angle = 2 * DataType.PI / .num
+				devangle = DataType.PI / 2 + (angle / 2)
 				For i = 0 To .num - 1
 					x = (.CircleDia / 2) * System.Math.Cos(devangle)
 					y = (.CircleDia / 2) * System.Math.Sin(devangle)
@@ -315,7 +315,7 @@ Friend Class CHeadCover
 			yy = 0
 			' 21 points in pi/40 steps run from 0 to pi/2, a quarter ellipse. The inner curve
 			' shrinks both semi-axes by tks.
-			angle = 3.14159265358979 / 40
+			angle = DataType.PI / 40
 			
 			oObjCol = mInvApp.TransientObjects.CreateObjectCollection
 			Dim oObjCol2 As ObjectCollection = mInvApp.TransientObjects.CreateObjectCollection
@@ -483,7 +483,7 @@ Public Class CHoleOnCover
             ' Orientation is turned by 270 degrees and converted to radians. For example, Orienti
             ' 90 gives 0 rad, so the hole sits at (0, Eccen); Orienti 0 gives 270 degrees, so it
             ' sits at (-Eccen, 0).
-            angle = ((Orienti + 270) Mod 360) / 180 * 3.14159265358979
+            angle = ((Orienti + 270) Mod 360) / 180 * DataType.PI
 
             ' Both branches put the plane at X = |Posi|. A non-zero Rotation only flips the
             ' plane's Z direction, which mirrors the sketch's second axis.
@@ -638,7 +638,7 @@ Friend Class CHoleOnCylinder
             Dim oLine As SketchLine
             Dim oLine2 As SketchLine
             Dim angle As Double
-            angle = ((Orienti + 270) Mod 360) / 180 * 3.14159265358979
+            angle = ((Orienti + 270) Mod 360) / 180 * DataType.PI
 
             ' The general formulas give an axis perpendicular to the hole offset only at the four
             ' quarter angles. The diagonals are overridden below.

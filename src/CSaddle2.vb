@@ -42,7 +42,7 @@ Public Class CSaddle2
             If mSaddle.Type = 1 Then
                 ' ID is 1-based, so ID 1 reads angleLoc(0) and ID 0 would fail. Value is in
                 ' Inventor's database units (radians), so 450 becomes 90 degrees, which is 1.5708.
-                rotation = (.angleLoc(ID - 1) Mod 360) / 180 * 3.14159265358979
+                rotation = (.angleLoc(ID - 1) Mod 360) / 180 * DataType.PI
                 SetModelParam("SupportAngle", rotation, "deg")
                 SetModelParam("SupportProjection", .xShellCenterToBase, "cm")
                 SetModelParam("BasePltWidth2", .wBase / 2, "cm")
@@ -67,7 +67,7 @@ Public Class CSaddle2
                     SetModelParam("WearPltLng1", (.depthWear - .depthBase) / 2, "cm")
                 End If
             Else
-                rotation = (.angleLoc(ID - 1) Mod 360) / 180 * 3.14159265358979
+                rotation = (.angleLoc(ID - 1) Mod 360) / 180 * DataType.PI
                 SetModelParam("SupportAngle", rotation, "deg")
                 SetModelParam("SupportProjection", .xShellCenterToBase, "cm")
                 SetModelParam("BasePltWidth2", .wBase / 2, "cm")

@@ -78,7 +78,7 @@ Friend Class CShellCylinder
                     SetModelParam("LargeOD", .KettleOD)
                     SetModelParam("SmallOD", .CylinderOD)
                     ' Parameter values are in radians, so 30 degrees becomes 0.5236.
-                    mUserParams("Angle").Value = .Angle * 3.14159265358979 / 180
+                    mUserParams("Angle").Value = .Angle * DataType.PI / 180
                 End With
 
             Case eSHELLCYLINDERTYPE.SHELL_REDUCER2
@@ -87,7 +87,7 @@ Friend Class CShellCylinder
                 With CylInd.Reducer2
                     SetModelParam("LargeOD", .KettleOD)
                     SetModelParam("SmallOD", .CylinderOD)
-                    mUserParams("Angle").Value = .Angle * 3.14159265358979 / 180
+                    mUserParams("Angle").Value = .Angle * DataType.PI / 180
                 End With
 
 

@@ -122,7 +122,7 @@ Friend Class CNozzle2
                     ' The value is given in radians and then shown in degrees. For example, AngP
                     ' 30 gives (30 + 270) Mod 360 = 300 deg, about 5.236 rad. For an offset nozzle
                     ' AngP lies between -270 and 90, so AngP + 270 is never negative.
-                    mParams.Item("Orientation").Value = ((AngP + 270) Mod 360) / 180 * 3.14159265358979
+                    mParams.Item("Orientation").Value = ((AngP + 270) Mod 360) / 180 * DataType.PI
                     mParams.Item("Orientation").Units = "deg"
                     SetParam(mParams, "PadOD", Nozz.Pad.OD)
                     SetParam(mParams, "NozzOD", Nozz.OD)
@@ -143,9 +143,9 @@ Friend Class CNozzle2
                         Case eDOMETYPE.DOME_CONE
                             mParams.Item("ConicalAngle").Units = "deg"
                             If Nozz.Dome.ConicalAngle > 0 Then
-                                mParams.Item("ConicalAngle").Value = Nozz.Dome.ConicalAngle * 3.14159265358979 / 180
+                                mParams.Item("ConicalAngle").Value = Nozz.Dome.ConicalAngle * DataType.PI / 180
                             Else
-                                mParams.Item("ConicalAngle").Value = 45 * 3.14159265358979 / 180
+                                mParams.Item("ConicalAngle").Value = 45 * DataType.PI / 180
                             End If
                         Case eDOMETYPE.DOME_TORIS
                             SetParam(mParams, "DishOR", Nozz.Dome.DishR)
@@ -215,9 +215,9 @@ Friend Class CNozzle2
                         If Nozz.Dome.Type = eDOMETYPE.DOME_CONE Then
                             mParams.Item("ConicalAngle").Units = "deg"
                             If Nozz.Dome.ConicalAngle > 0 Then
-                                mParams.Item("ConicalAngle").Value = Nozz.Dome.ConicalAngle * 3.14159265358979 / 180
+                                mParams.Item("ConicalAngle").Value = Nozz.Dome.ConicalAngle * DataType.PI / 180
                             Else
-                                mParams.Item("ConicalAngle").Value = 45 * 3.14159265358979 / 180
+                                mParams.Item("ConicalAngle").Value = 45 * DataType.PI / 180
                             End If
                         End If
                     End If
@@ -269,7 +269,7 @@ Friend Class CNozzle2
                             AngP = (360 - Nozz.Orient) Mod 360
                         End If
                     End If
-                    mParams.Item("Orientation").Value = ((AngP + 270) Mod 360) / 180 * 3.14159265358979
+                    mParams.Item("Orientation").Value = ((AngP + 270) Mod 360) / 180 * DataType.PI
                     mParams.Item("Orientation").Units = "deg"
 
                     SetParam(mParams, "FlangeRadius", Nozz.NozzFlange.OD / 2)
@@ -316,7 +316,7 @@ Friend Class CNozzle2
         If NozzleAttachedToFlat Then
             ' Flat heads use Orient directly with no mirroring. For example, Orient 0 gives 270
             ' deg, about 4.712 rad. Dome parts are left at zero.
-            mParams.Item("Orientation").Value = ((Nozz.Orient + 270) Mod 360) / 180 * 3.14159265358979
+            mParams.Item("Orientation").Value = ((Nozz.Orient + 270) Mod 360) / 180 * DataType.PI
         Else
             mParams.Item("Orientation").Value = 0
         End If
@@ -333,7 +333,7 @@ Friend Class CNozzle2
     Public Function OffsetNozzleAngle(ByRef Nozz As tagNOZZLE) As Double
 
         Dim dReturn As Double
-        dReturn = Atan(Nozz.XdistOffHeadCenter / Nozz.YDistOffHeadCenter) * 180 / 3.14159265358979 - 180
+        dReturn = Atan(Nozz.XdistOffHeadCenter / Nozz.YDistOffHeadCenter) * 180 / DataType.PI - 180
         If Nozz.YDistOffHeadCenter < 0 Then
             dReturn = dReturn + 180
         End If
