@@ -780,8 +780,7 @@ Public Class CApplication
         nod.Title = TITLE_BAFFLES
         nod.IsSelected = False
         nod.Name = "BAFFLES"
-        Dim img As New BitmapImage(New System.Uri("/EvreRix;component/Resources/BAFFLE.bmp", System.UriKind.RelativeOrAbsolute))
-        nod.Image = img
+        nod.Image = New BitmapImage(New System.Uri("/EvreRix;component/Resources/BAFFLE.bmp", System.UriKind.RelativeOrAbsolute))
         nodeBDASM.Children.Add(nod)
         Return nod
     End Function
@@ -1010,9 +1009,7 @@ Public Class CApplication
 
         ' The tree view gets a list that holds only the root; CreateExchanger reads list(0) back.
         Dim ls As New List(Of CTreeNode)
-        Dim item As CTreeNode
-        item = nodE
-        ls.Add(item)
+        ls.Add(nodE)
         mForm.twList.ItemsSource = ls
         ' Nozzle nodes come last because FindNozzle uses the Posi values set above.
         BuildComponentList(nodE)
@@ -1021,7 +1018,6 @@ Public Class CApplication
         Dim StartTime As String
         StartTime = DateTime.Now.ToString("T")
         Dim root As CTreeNode
-        Dim Items As System.Windows.Controls.ItemCollection = mForm.twList.Items
 
         ' Nothing happens without a tree, so BuildTreeView must have run first.
         Dim list As List(Of CTreeNode) = mForm.twList.ItemsSource
@@ -1167,7 +1163,7 @@ Public Class CApplication
             True)
 
             SetUOM(oDoc)
-            Return CType(oDoc, PartDocument)
+            Return oDoc
         Catch ex As Exception
             Throw New Exception("Encounter exception in CApplication.CreatePartDoc function", ex)
         End Try
@@ -1200,7 +1196,7 @@ Public Class CApplication
             oDoc = mApp.Documents.Add(DocumentTypeEnum.kPartDocumentObject, TempFile, False)
 
             SetUOM(oDoc)
-            Return CType(oDoc, PartDocument)
+            Return oDoc
         Catch ex As Exception
             Throw New Exception("Encounter exception in CApplication.CreateBodyFlange() function", ex)
         End Try
@@ -1236,7 +1232,7 @@ Public Class CApplication
             oDoc = mApp.Documents.Add(DocumentTypeEnum.kPartDocumentObject, TempFile, False)
 
             SetUOM(oDoc)
-            Return CType(oDoc, PartDocument)
+            Return oDoc
         Catch ex As Exception
             Throw New Exception("Encounter exception in CApplication.CreateSaddle() function", ex)
         End Try
@@ -1332,7 +1328,7 @@ Public Class CApplication
             If Dir(TempFile) <> "" Then
                 oDoc = mApp.Documents.Add(DocumentTypeEnum.kPartDocumentObject, TempFile, False)
                 SetUOM(oDoc)
-                Return CType(oDoc, PartDocument)
+                Return oDoc
             Else
                 Return Nothing
             End If
@@ -1358,7 +1354,7 @@ Public Class CApplication
             End Select
             oDoc = mApp.Documents.Add(DocumentTypeEnum.kPartDocumentObject, TempFile, False)
             SetUOM(oDoc)
-            Return CType(oDoc, PartDocument)
+            Return oDoc
         Catch ex As Exception
             Throw New Exception("Encounter exception in CApplication.CreateShell() function", ex)
         End Try
@@ -1379,7 +1375,7 @@ Public Class CApplication
             oDoc = mApp.Documents.Add(DocumentTypeEnum.kPartDocumentObject, TempFile, False)
 
             SetUOM(oDoc)
-            Return CType(oDoc, PartDocument)
+            Return oDoc
         Catch ex As Exception
             Throw New Exception("Encounter exception in CApplication.CreateExpj() function", ex)
         End Try
@@ -1415,7 +1411,7 @@ Public Class CApplication
             Else
                 oDoc = mApp.Documents.Add(DocumentTypeEnum.kPartDocumentObject, TempFile, False)
                 SetUOM(oDoc)
-                Return CType(oDoc, PartDocument)
+                Return oDoc
             End If
         Catch ex As Exception
             Throw New Exception("Encounter exception in CApplication.CreateCover() function", ex)
@@ -1448,7 +1444,7 @@ Public Class CApplication
             DraftingStandardEnum.kDefault_DraftingStandard), _
             True)
             SetUOM(oDoc)
-            Return CType(oDoc, AssemblyDocument)
+            Return oDoc
         Catch ex As Exception
             Throw New Exception("Encounter exception in CApplication.CreateAssemblyDoc() function", ex)
         End Try
@@ -1643,7 +1639,6 @@ Public Class CApplication
     End Function
 
     Private Sub BuildComponentList(ByVal node As CTreeNode)
-        Dim Items As System.Windows.Controls.ItemCollection = mForm.twList.Items
         Dim NozzChr As String
         ' 65 is the character code of "A". Tube side nozzles are lettered on from A across the
         ' front head cylinder, the front cover and the rear head, in that order. Shell side
@@ -1669,7 +1664,7 @@ Public Class CApplication
             Do While inode <= 9
                 NozzNum = gExchanger.FrontHead.Cylinder.NozzNum(inode)
                 If NozzNum <= 0 Then Exit Do
-                NozzChr = CStr(Chr(ChrNum))
+                NozzChr = Chr(ChrNum)
                 pnode = New CTreeNode
                 pnode.Text = "Tube side nozzle " + NozzChr + ", tube side nozzle " + NozzChr + ".ipt"
                 pnode.Title = "Tube side nozzle " + NozzChr + ", tube side nozzle " + NozzChr + ".ipt"
@@ -1689,7 +1684,7 @@ Public Class CApplication
             Do While inode <= 9
                 NozzNum = gExchanger.FrontHead.Cover.NozzNum(inode)
                 If NozzNum <= 0 Then Exit Do
-                NozzChr = CStr(Chr(ChrNum))
+                NozzChr = Chr(ChrNum)
                 pnode = New CTreeNode
                 pnode.Text = "Tube side nozzle " & NozzChr & ", tube side nozzle " & NozzChr & ".ipt"
                 pnode.Title = "Tube side nozzle " & NozzChr & ", tube side nozzle " & NozzChr _
@@ -1716,7 +1711,7 @@ Public Class CApplication
                 Do While inode <= 9
                     NozzNum = gExchanger.RearHead.Cylinder.NozzNum(inode)
                     If NozzNum <= 0 Then Exit Do
-                    NozzChr = CStr(Chr(ChrNum))
+                    NozzChr = Chr(ChrNum)
                     pnode = New CTreeNode
                     pnode.Text = "Tube side nozzle " & NozzChr & ", tube side nozzle " & NozzChr & ".ipt"
                     pnode.Title = "Tube side nozzle " & NozzChr & ", tube side nozzle " & NozzChr _
@@ -1736,7 +1731,7 @@ Public Class CApplication
                 Do While inode <= 9
                     NozzNum = gExchanger.RearHead.Cover.NozzNum(inode)
                     If NozzNum <= 0 Then Exit Do
-                    NozzChr = CStr(Chr(ChrNum))
+                    NozzChr = Chr(ChrNum)
                     pnode = New CTreeNode
                     pnode.Text = "Tube side nozzle " & NozzChr & ", tube side nozzle " & NozzChr & ".ipt"
                     pnode.Title = "Tube side nozzle " & NozzChr & ", tube side nozzle " & NozzChr _
@@ -1763,7 +1758,7 @@ Public Class CApplication
                 Do While inode <= 9
                     NozzNum = gExchanger.ShellCover.Cover.NozzNum(inode)
                     If NozzNum <= 0 Then Exit Do
-                    NozzChr = CStr(Chr(ChrNum))
+                    NozzChr = Chr(ChrNum)
                     pnode = New CTreeNode
                     pnode.Text = "Shell side nozzle " & NozzChr & ", shell side nozzle " & NozzChr & ".ipt"
                     pnode.Title = "Shell side nozzle " & NozzChr & ", shell side nozzle " & NozzChr _
@@ -1787,7 +1782,7 @@ Public Class CApplication
             Do While inode <= 9
                 NozzNum = gExchanger.Shell.Cylinder.Cylinder1.NozzNum(inode)
                 If NozzNum <= 0 Then Exit Do
-                NozzChr = CStr(Chr(ChrNum))
+                NozzChr = Chr(ChrNum)
                 pnode = New CTreeNode
                 pnode.Text = "Shell side nozzle " & NozzChr & ", shell side nozzle " & NozzChr & ".ipt"
                 pnode.Title = "Shell side nozzle " & NozzChr & ", shell side nozzle " & NozzChr _
@@ -1811,7 +1806,7 @@ Public Class CApplication
                     Do While inode <= 9
                         NozzNum = gExchanger.Shell.Cylinder.Kettle.NozzNum(inode)
                         If NozzNum <= 0 Then Exit Do
-                        NozzChr = CStr(Chr(ChrNum))
+                        NozzChr = Chr(ChrNum)
                         pnode = New CTreeNode
                         pnode.Text = "Shell side nozzle " & NozzChr & ", shell side nozzle " & NozzChr & ".ipt"
                         pnode.Title = "Shell side nozzle " & NozzChr & ", shell side nozzle " & NozzChr _
@@ -1853,7 +1848,7 @@ Public Class CApplication
                 Do While inode <= 9
                     NozzNum = .NozzNum(inode)
                     If NozzNum <= 0 Then Exit Do
-                    NozzChr = CStr(Chr(ChrNum))
+                    NozzChr = Chr(ChrNum)
                     pnode = New CTreeNode
                     pnode.Text = "Shell side nozzle " & NozzChr & ", shell side nozzle " & NozzChr & ".ipt"
                     pnode.Title = "Shell side nozzle " & NozzChr & ", shell side nozzle " & NozzChr _
@@ -1875,7 +1870,7 @@ Public Class CApplication
                 Do While inode <= 9
                     NozzNum = gExchanger.Shell.Cylinder.Cylinder2.NozzNum(inode)
                     If NozzNum <= 0 Then Exit Do
-                    NozzChr = CStr(Chr(ChrNum))
+                    NozzChr = Chr(ChrNum)
                     pnode = New CTreeNode
                     pnode.Text = "Shell side nozzle " & NozzChr & ", shell side nozzle " & NozzChr & ".ipt"
                     pnode.Title = "Shell side nozzle " & NozzChr & ", shell side nozzle " & NozzChr _
@@ -2793,9 +2788,7 @@ Public Class CApplication
                             ' the cylinder length.
                             If .CoverType = 6 Then
                                 Dim FHead As tagHEAD = gExchanger.FrontHead
-                                Dim temp_ConeHeadLength As Double
-                                temp_ConeHeadLength = Math.Tan((90.0 - FHead.Cover.ConicalAngle) * Math.PI / 180) * (FHead.Cover.OD / 2 - FHead.Cover.ConeSmallOD / 2) + FHead.Cover.CylinderLength
-                                .ConeHeadLength = temp_ConeHeadLength
+                                .ConeHeadLength = Math.Tan((90.0 - FHead.Cover.ConicalAngle) * Math.PI / 180) * (FHead.Cover.OD / 2 - FHead.Cover.ConeSmallOD / 2) + FHead.Cover.CylinderLength
                             End If
                         End If
                         If .HeadLoc = 2 Then
@@ -2809,9 +2802,7 @@ Public Class CApplication
                             .ConeHeadLength = 0
                             If .CoverType = 6 Then
                                 Dim RHead As tagHEAD = gExchanger.RearHead
-                                Dim temp_ConeHeadLength As Double
-                                temp_ConeHeadLength = Math.Tan((90.0 - RHead.Cover.ConicalAngle) * Math.PI / 180) * (RHead.Cover.OD / 2 - RHead.Cover.ConeSmallOD / 2) + RHead.Cover.CylinderLength
-                                .ConeHeadLength = temp_ConeHeadLength
+                                .ConeHeadLength = Math.Tan((90.0 - RHead.Cover.ConicalAngle) * Math.PI / 180) * (RHead.Cover.OD / 2 - RHead.Cover.ConeSmallOD / 2) + RHead.Cover.CylinderLength
                             End If
 
                         End If

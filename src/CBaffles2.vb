@@ -73,7 +73,7 @@ Friend Class CBaffles2
 
         Dim oDoc As AssemblyDocument = _cApp.CreateAssemblyDoc
         Dim oOccs As ComponentOccurrences = oDoc.ComponentDefinition.Occurrences
-        Dim oTG As TransientGeometry = CType(oDoc.Parent, Inventor.Application).TransientGeometry
+        Dim oTG As TransientGeometry = oDoc.Parent.TransientGeometry
         Dim oMatrix As Matrix = oTG.CreateMatrix()
         Dim PartFileName As String
         mInv.UIForm.BGWorker.ReportProgress(1, "Creating baffles " & mFilename & ".iam...")
@@ -208,11 +208,7 @@ Friend Class CBaffles2
                 BafDist2 = gExchanger.baffles.CutDist(2)
                 If BafDist1 = 0 Or BafDist2 = 0 Then GoTo Ending
                 Create2ArcPiceBy2Dist(BafDist1, BafDist2)
-                Dim _D11 As Double
-                Dim _D22 As Double
-                _D11 = -BafDist1
-                _D22 = -BafDist2
-                Create2ArcPiceBy2Dist(_D11, _D22)
+                Create2ArcPiceBy2Dist(-BafDist1, -BafDist2)
                 mLimits(0).Low = -BafDist2 - mTubR
                 mLimits(0).Up = -BafDist1 + mTubR
                 mLimits(1).Low = BafDist1 - mTubR
@@ -224,10 +220,8 @@ Friend Class CBaffles2
                 Create2ArcPiceBy1Dist(BafDist1)
                 BafSign = -1
                 Create1ArcPiceBy1Dist(BafDist2, BafSign)
-                Dim _D22 As Double
-                _D22 = -BafDist2
                 BafSign = 1
-                Create1ArcPiceBy1Dist(_D22, BafSign)
+                Create1ArcPiceBy1Dist(-BafDist2, BafSign)
                 mLimits(0).Low = -mBafR
                 mLimits(0).Up = -BafDist2 + mTubR
                 mLimits(1).Low = -BafDist1 - mTubR
@@ -340,7 +334,7 @@ Ending:
             For i As Integer = 0 To .Rows - 1
                 If .NumPerRow(i) < 1 Then Continue For
                 mCount += .NumPerRow(i)
-                mInv.UIForm.BGWorker.ReportProgress(1, "Creating tube holes " & CStr(mCount) & "/" & CStr(mTubes) & "...")
+                mInv.UIForm.BGWorker.ReportProgress(1, "Creating tube holes " & mCount & "/" & mTubes & "...")
                 CreateRowHoles(i, i)
             Next
         End With
@@ -361,7 +355,7 @@ Ending:
             ' row's sketch got any circle.
             mHasProfile = False
             oSketch = mInvDoc.ComponentDefinition.Sketches.Add(mPlaneYZ)
-            oSketch.Name = "skeTubeHoles" & CStr(StartRow)
+            oSketch.Name = "skeTubeHoles" & StartRow
             oSketchCircles = oSketch.SketchCircles
             For j As Short = StartRow To EndRow
                 If .NumPerRow(j) < 1 Then Continue For

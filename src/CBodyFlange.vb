@@ -64,8 +64,7 @@ Friend Class CBodyFlange
                 Dim BoltAcrossDeg As Double = 360 / (.num * 2) * Math.PI / 180
                 Dim BoltR As Double = .CircleDia / 2
                 ' if only one bolt, it will make a mess up.
-                Dim BoltSideL As Double = 0.0
-                BoltSideL = System.Math.Sin(BoltAcrossDeg) * BoltR
+                Dim BoltSideL As Double = System.Math.Sin(BoltAcrossDeg) * BoltR
                 SetModelParam("SideAcrossAngleLength", BoltSideL)
             End With
 

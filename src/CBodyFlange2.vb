@@ -12,7 +12,7 @@ Friend Class CBodyFlange2
 
 	Public Sub Create(ByRef param As ParameterForCreate) Implements IInventor.Create
 		Dim oInv As CApplication = param.CApp
-		Dim Flange, tempFlange As tagBODYFLANGE
+		Dim Flange As tagBODYFLANGE
 		Dim FileName As String
 		Dim iFlangeType As eFLANGECREATION
 
@@ -28,12 +28,10 @@ Friend Class CBodyFlange2
 		' With no flange data an empty flange is used, so nothing is created unless its OD is
 		' positive.
 		If obj Is Nothing Then
-			Dim emp As New tagBODYFLANGE
-			tempFlange = emp
+			Flange = New tagBODYFLANGE
 		Else
-			tempFlange = CType(obj, tagBODYFLANGE)
+			Flange = CType(obj, tagBODYFLANGE)
 		End If
-		Flange = tempFlange
 		FileName = param.FileName
 		iFlangeType = param.E_FLANGECREATION
 

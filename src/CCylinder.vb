@@ -18,16 +18,14 @@ Friend Class CCylinder
 
 	Public Sub Create(ByRef param As ParameterForCreate) Implements IInventor.Create
 		Dim oInv As CApplication = param.CApp
-		Dim Cylinder, tempCylinder As tagCYLINDER
+		Dim Cylinder As tagCYLINDER
 		Dim FileName As String
 		Dim obj As Object = param.Obj
 		If obj Is Nothing Then
-			Dim emp As New tagCYLINDER
-			tempCylinder = emp
+			Cylinder = New tagCYLINDER
 		Else
-			tempCylinder = CType(obj, tagCYLINDER)
+			Cylinder = CType(obj, tagCYLINDER)
 		End If
-		Cylinder = tempCylinder
 		FileName = param.FileName
 		' A zero or negative length creates and saves nothing.
 		If Cylinder.length <= 0 Then Exit Sub

@@ -46,7 +46,7 @@ Friend Class CHeadAsm
                                 Dim param1 As ParameterForCreate = New ParameterForCreate()
 
                                 param1.CApp = cApp
-                                param1.Obj = CType(mHead.Cylinder, Object)
+                                param1.Obj = mHead.Cylinder
                                 param1.FileName = frm.GetFilename(node)
 
                                 CylinderCreator.Create(param1)
@@ -62,7 +62,7 @@ Friend Class CHeadAsm
                                 Dim param1 As ParameterForCreate = New ParameterForCreate()
 
                                 param1.CApp = cApp
-                                param1.Obj = CType(mHead.Cover, Object)
+                                param1.Obj = mHead.Cover
                                 param1.FileName = frm.GetFilename(node)
 
                                 HeadCoverCreator.Create(param1)
@@ -74,7 +74,7 @@ Friend Class CHeadAsm
                                 Dim param1 As ParameterForCreate = New ParameterForCreate()
 
                                 param1.CApp = cApp
-                                param1.Obj = CType(mHead.BackFlange, Object)
+                                param1.Obj = mHead.BackFlange
                                 param1.FileName = frm.GetFilename(node)
 
                                 CFlangeCreator.Create(param1)

@@ -28,8 +28,7 @@ Friend Class CHeadCover
 
 		Dim oObj As tagHEADCOVER
 		If param.Obj Is Nothing Then
-			Dim dummy1 = New tagHEADCOVER()
-			oObj = dummy1
+			oObj = New tagHEADCOVER()
 		Else
 			oObj = CType(param.Obj, tagHEADCOVER)
 		End If
@@ -269,28 +268,13 @@ Friend Class CHeadCover
 		
 		' All three points have z = 0, so the plane lies in XY with its sketch origin shifted to X
 		' = Offset.
-		oWP1 = mInvDoc.ComponentDefinition.WorkPoints.AddFixed(mTG.CreatePoint((CType(Offset, _
-			Double)),  _
-			(CType(0, _
-			Double)),  _
-			(CType(0, _
-			Double))), True)
+		oWP1 = mInvDoc.ComponentDefinition.WorkPoints.AddFixed(mTG.CreatePoint(Offset, 0, 0), True)
 		oWP1.Visible = False
 		oWPCol.Add(oWP1)
-		oWP2 = mInvDoc.ComponentDefinition.WorkPoints.AddFixed(mTG.CreatePoint((CType(Offset, _
-			Double)),  _
-			(CType(10, _
-			Double)),  _
-			(CType(0, _
-			Double))), True)
+		oWP2 = mInvDoc.ComponentDefinition.WorkPoints.AddFixed(mTG.CreatePoint(Offset, 10, 0), True)
 		oWP2.Visible = False
 		oWPCol.Add(oWP2)
-		oWP3 = mInvDoc.ComponentDefinition.WorkPoints.AddFixed(mTG.CreatePoint((CType(Offset + 10, _
-			Double)),  _
-			(CType(0, _
-			Double)),  _
-			(CType(0, _
-			Double))), True)
+		oWP3 = mInvDoc.ComponentDefinition.WorkPoints.AddFixed(mTG.CreatePoint(Offset + 10, 0, 0), True)
 		oWP3.Visible = False
 		oWPCol.Add(oWP3)
 		

@@ -94,7 +94,6 @@ Friend Class CTubes : Implements IInventor
         Dim vParams As Inventor.ModelParameters
         Dim sTemplate As String
         Dim sTubeFilename As String
-        Dim Dxf As Object
 
         sTubeFilename = mDocName & " UTube " & CInt(gExchanger.Tubes.Length * 10) & "X" & CInt(BendInMM) & ".ipt"
 
@@ -147,7 +146,6 @@ Friend Class CTubes : Implements IInventor
     ''' </summary>
     Public Sub CreateUTubes4P()
         Dim i As Integer
-        Dim oTubes As tagTUBES
 
         With gExchanger.Tubes
             For i = 0 To .Rows - 1
@@ -198,7 +196,7 @@ Friend Class CTubes : Implements IInventor
 
         oAsmDoc = mInv.CreateAssemblyDoc()
         oTubeDefs = oAsmDoc.ComponentDefinition.Occurrences
-        oTG = CType(oAsmDoc.Parent, Inventor.Application).TransientGeometry()
+        oTG = oAsmDoc.Parent.TransientGeometry()
         oMatrix = oTG.CreateMatrix
 
         With gExchanger.Tubes
@@ -247,7 +245,6 @@ Friend Class CTubes : Implements IInventor
     '''' </summary>
     Private Sub CreateUTubes2P()
         Dim i As Integer
-        Dim oTubes As tagTUBES
 
         With gExchanger.Tubes
             ' Only the first half of the rows is walked, because each U-tube joins a row to its
@@ -276,11 +273,10 @@ Friend Class CTubes : Implements IInventor
         Dim dX, dY As Double
         Dim i, EndI As Short
         Dim TubeFilename As String
-        Dim NumTubes As Double
 
         oAsmDoc = mInv.CreateAssemblyDoc
         oTubeDefs = oAsmDoc.ComponentDefinition.Occurrences
-        oTG = CType(oAsmDoc.Parent, Inventor.Application).TransientGeometry()
+        oTG = oAsmDoc.Parent.TransientGeometry()
         oMatrix = oTG.CreateMatrix
 
 
@@ -389,7 +385,7 @@ Friend Class CTubes : Implements IInventor
 
         oAsmDoc = mInv.CreateAssemblyDoc
         oTubeDefs = oAsmDoc.ComponentDefinition.Occurrences
-        oTG = CType(oAsmDoc.Parent, Inventor.Application).TransientGeometry()
+        oTG = oAsmDoc.Parent.TransientGeometry()
         oMatrix = oTG.CreateMatrix
         ' RowStart and RowEnd are 1-based and inclusive.
         For i = RowStart - 1 To RowEnd - 1

@@ -51,12 +51,6 @@ Partial Public Class InventorDrawing
         btnCancel.IsEnabled = False
     End Sub
 
-    Private ReadOnly Property mTextBoxPrefixValue As String
-        Get
-            mTextBoxPrefixValue = mPrefixText
-        End Get
-    End Property
-
     ''' <summary>
     ''' Assign value to the Handle property of this object that implement the System.Windows.Forms.IWin32Window interface
     ''' </summary>
@@ -82,7 +76,7 @@ Partial Public Class InventorDrawing
     ''' </summary>
     Public ReadOnly Property TextBoxPrefixValue As String
         Get
-            TextBoxPrefixValue = mTextBoxPrefixValue
+            TextBoxPrefixValue = mPrefixText
         End Get
     End Property
 
@@ -162,7 +156,7 @@ Partial Public Class InventorDrawing
     Public Function GetFilePrefix() As String
         ' CheckFileLocation removes the trailing backslash from mFilelocation, so exactly one
         ' separator is added here. A Nothing prefix concatenates as empty, giving "C:\Out\".
-        GetFilePrefix = mFilelocation + "\" + mTextBoxPrefixValue
+        GetFilePrefix = mFilelocation + "\" + mPrefixText
     End Function
 
     ''' <summary>
@@ -190,10 +184,10 @@ Partial Public Class InventorDrawing
             If iIndex >= 0 Then
                 ' Before the first UpdateName the prefix is Nothing, and the name is just the
                 ' location plus the part.
-                If (mTextBoxPrefixValue Is Nothing) Then
+                If (mPrefixText Is Nothing) Then
                     sReturnString = mFilelocation + "\" + Node.Title.Substring(iIndex + 2)
                 Else
-                    sReturnString = mFilelocation + "\" + mTextBoxPrefixValue.Trim() + " " +
+                    sReturnString = mFilelocation + "\" + mPrefixText.Trim() + " " +
                                     Node.Title.Substring(iIndex + 2)
                 End If
             Else
@@ -542,8 +536,7 @@ Partial Public Class InventorDrawing
 
     Private Sub mBGWork_ProgressChanged(sender As Object, e As ProgressChangedEventArgs) Handles mBGWork.ProgressChanged
         ' UserState must carry a non-null message, or a progress report throws here.
-        Dim mStatusText As String = e.UserState.ToString
-        Call Me.SetStatusBar(0, mStatusText)
+        Call Me.SetStatusBar(0, e.UserState.ToString)
     End Sub
 
     Private Sub btnClose_Click_1(sender As Object, e As RoutedEventArgs) Handles btnClose.Click

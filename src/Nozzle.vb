@@ -26,8 +26,7 @@ Friend Class CNozzle2
         Dim e_NOZZLECREATION As eNOZZLECREATION = param.E_NOZZLECREATION
 
         If oAny Is Nothing Then
-            Dim temp As New tagNOZZLE
-            Nozz = temp
+            Nozz = New tagNOZZLE
         Else
             Nozz = CType(oAny, tagNOZZLE)
         End If
@@ -202,9 +201,7 @@ Friend Class CNozzle2
                             ' example, 8 bolts give 360 / 16 = 22.5 deg, about 0.3927 rad.
                             HalfPitchAngle = (360 / (.num * 2)) * Math.PI / 180
                             Dim R As Double = .CircleDia / 2
-                            Dim Tmp As Double = 0
-                            Tmp = Sin(HalfPitchAngle) * R
-                            SetParam(mParams, "SideAcrossAngleLength", Tmp)
+                            SetParam(mParams, "SideAcrossAngleLength", Sin(HalfPitchAngle) * R)
                         End If
 
                     End With
@@ -290,9 +287,7 @@ Friend Class CNozzle2
                             Dim HalfPitchAngle As Double
                             HalfPitchAngle = (360 / (.num * 2)) * Math.PI / 180
                             Dim R As Double = .CircleDia / 2
-                            Dim Tmp As Double = 0
-                            Tmp = Sin(HalfPitchAngle) * R
-                            SetParam(mParams, "SideAcrossAngleLength", Tmp)
+                            SetParam(mParams, "SideAcrossAngleLength", Sin(HalfPitchAngle) * R)
                         End If
 
                     End With
