@@ -468,22 +468,21 @@ Ending:
         Dim oSketchCircles As SketchCircles
 
         With gExchanger.TieRods
-            Dim FlagHasSketch As Boolean = True
+            Dim NeedsSketch As Boolean = True
             For i As Short = 0 To .num - 1
                 Dim x As Double = .Loc(i).x
                 Dim y As Double = .Loc(i).y
                 If IsOnTheBaffle(x, y) = False Then Continue For
                 ' The tie-rod sketch is created only for the first rod that falls on the baffle.
-                ' FlagHasSketch stays True while no sketch exists.
-                If FlagHasSketch Then
+                If NeedsSketch Then
                     oSketch = mInvDoc.ComponentDefinition.Sketches.Add(mPlaneYZ)
                     oSketch.Name = "skeTieRod"
                     oSketchCircles = oSketch.SketchCircles
-                    FlagHasSketch = False
+                    NeedsSketch = False
                 End If
                 oSketchCircles.AddByCenterRadius(mTG.CreatePoint2d(y, x), gExchanger.baffles.TieRodHoleOD / 2)
             Next
-            If FlagHasSketch = False Then
+            If NeedsSketch = False Then
                 Dim oProfile As Profile
                 oProfile = oSketch.Profiles.AddForSolid
                 ' Cut depth is the tube length rather than the baffle thickness.

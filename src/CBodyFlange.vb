@@ -61,10 +61,10 @@ Friend Class CBodyFlange
                 ' Half the angle between bolts, in radians. Example: 8 bolts gives 22.5° = 0.3927,
                 ' and the half chord between two bolts is Sin(0.3927) times the radius. Zero bolts
                 ' gives NaN.
-                Dim BoltAcrossDeg As Double = 360 / (.num * 2) * Math.PI / 180
+                Dim BoltAcrossAngle As Double = 360 / (.num * 2) * Math.PI / 180
                 Dim BoltR As Double = .CircleDia / 2
                 ' if only one bolt, it will make a mess up.
-                Dim BoltSideL As Double = System.Math.Sin(BoltAcrossDeg) * BoltR
+                Dim BoltSideL As Double = System.Math.Sin(BoltAcrossAngle) * BoltR
                 SetModelParam("SideAcrossAngleLength", BoltSideL)
             End With
 

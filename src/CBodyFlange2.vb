@@ -21,8 +21,8 @@ Friend Class CBodyFlange2
 		Dim paramValue As Double = 0.0#
 		Dim FType As eBODYFLANGETYPE
 
-		Dim TS_OD, Area As Double
-		Dim TS_ID As Double
+		Dim BoltR, HalfPitchAngle As Double
+		Dim BoltSideL As Double
 
 		Dim obj As Object = param.Obj
 		' With no flange data an empty flange is used, so nothing is created unless its OD is
@@ -126,12 +126,11 @@ Friend Class CBodyFlange2
 
 				' Example: 8 bolts on a 50 diameter circle gives 22.5 degrees = 0.3927, Sin =
 				' 0.3827, times radius 25 = 9.57, half the chord between two bolts.
-				Area = 360 / (.num * 2.0#) * Math.PI / 180
-				TS_OD = .CircleDia / 2
-				TS_ID = 0
-				TS_ID = Math.Sin(Area) * TS_OD
+				HalfPitchAngle = 360 / (.num * 2.0#) * Math.PI / 180
+				BoltR = .CircleDia / 2
+				BoltSideL = Math.Sin(HalfPitchAngle) * BoltR
 				paramName = "SideAcrossAngleLength"
-				SetModelParam(paramName, TS_ID)
+				SetModelParam(paramName, BoltSideL)
 			End With
 		End If
 		' Update regenerates the geometry from the new parameters before the save.

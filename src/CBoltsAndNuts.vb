@@ -142,8 +142,8 @@ Friend Class CBoltsAndNuts
 		Dim HomeForm As InventorDrawing = oInv.UIForm
 		Dim invApp As Inventor.Application
 		If AssmDoc Is Nothing Then AssmDoc = oInv.CreateAssemblyDoc
-		Dim invDoc As Inventor.ComponentOccurrences
-		invDoc = AssmDoc.ComponentDefinition.Occurrences
+		Dim oOccs As Inventor.ComponentOccurrences
+		oOccs = AssmDoc.ComponentDefinition.Occurrences
 		invApp = AssmDoc.Parent
 
 		Dim X, Y As Double
@@ -192,13 +192,13 @@ Friend Class CBoltsAndNuts
 
 		Dim intNum As Short = Bolts.num
 		Dim I1 As Short
-		Dim Spacing, SpacingAngle, BoltCirR As Double
+		Dim Spacing, SpacingAngle, NutOffset As Double
 		' Example: 8 bolts gives a 45 degree pitch, with the first bolt at 112.5 degrees so the
 		' bolts straddle the vertical.
 		Spacing = 2 * DataType.PI / intNum
 		SpacingAngle = DataType.PI / 2 + Spacing / 2
 		' Example: OD 2 gives 0.65625*1.8 = 1.18125, used as the axial offset of the bolt and nut.
-		BoltCirR = NutHeadTks * (Bolts.OD - 0.2)
+		NutOffset = NutHeadTks * (Bolts.OD - 0.2)
 		Dim tg As Inventor.TransientGeometry
 		Dim Matrix As Inventor.Matrix
 		Dim cenDia As Integer
@@ -215,12 +215,12 @@ Friend Class CBoltsAndNuts
 				' SetToRotation resets the matrix each pass, turning the part axis onto X. Only
 				' the translation then changes for the bolt and its two nuts.
 				Matrix.SetToRotation(DataType.PI / 2, tg.CreateVector(0, 1, 0), tg.CreatePoint(0, 0, 0))
-				Matrix.SetTranslation(tg.CreateVector(ZShift + BoltCirR + 0.3, X, Y), False)
-				invDoc.Add(PartName, Matrix)
-				Matrix.SetTranslation(tg.CreateVector(ZShift - (BoltZ - BoltCirR - 0.6), X, Y), False)
-				invDoc.Add(NutName, Matrix)
+				Matrix.SetTranslation(tg.CreateVector(ZShift + NutOffset + 0.3, X, Y), False)
+				oOccs.Add(PartName, Matrix)
+				Matrix.SetTranslation(tg.CreateVector(ZShift - (BoltZ - NutOffset - 0.6), X, Y), False)
+				oOccs.Add(NutName, Matrix)
 				Matrix.SetTranslation(tg.CreateVector(ZShift, X, Y), False)
-				invDoc.Add(NutName, Matrix)
+				oOccs.Add(NutName, Matrix)
 				SpacingAngle = SpacingAngle + Spacing
 			Next
 		End With

@@ -36,18 +36,18 @@ Friend Class CBundleAsm
 							If xChild.IsSelected = True Then
 								obj = Factory.GetTubesheet2()
 								Dim TS As tagTUBESHEET = gExchanger.FrontTS
-								Dim Children1 As CTreeNode
+								Dim OptionNode As CTreeNode
 								' A tubesheet is built only if its thickness exceeds both index-1
 								' gasket recesses.
 								If TS.tks - TS.recessGaskID(1).tks - TS.recessGaskOD(1).tks > 0 Then
-									Children1 = xChild.GetTreeNodeByName("FRONTTSOPT")
-									If Not Children1 Is Nothing Then
+									OptionNode = xChild.GetTreeNodeByName("FRONTTSOPT")
+									If Not OptionNode Is Nothing Then
 										Dim param1 As New ParameterForCreate
 										param1.CApp = oInv
 										param1.Obj = gExchanger.FrontTS
 										param1.FileName = HomeForm.GetFilename(xChild)
 										param1.Location = "FRONT"
-										param1.IsCreateTubeHoles = Children1.IsSelected
+										param1.IsCreateTubeHoles = OptionNode.IsSelected
 										obj.Create(param1)
 									End If
 									' The front tubesheet is recorded whenever the thickness check
@@ -62,15 +62,15 @@ Friend Class CBundleAsm
 								obj = Factory.GetTubesheet2()
 								Dim TS As tagTUBESHEET = gExchanger.RearTS
 								If TS.tks - TS.recessGaskID(1).tks - TS.recessGaskOD(1).tks > 0 Then
-									Dim Children1 As CTreeNode
-									Children1 = xChild.GetTreeNodeByName("REARTSOPT")
-									If Not Children1 Is Nothing Then
+									Dim OptionNode As CTreeNode
+									OptionNode = xChild.GetTreeNodeByName("REARTSOPT")
+									If Not OptionNode Is Nothing Then
 										Dim param1 As New ParameterForCreate
 										param1.CApp = oInv
 										param1.Obj = gExchanger.RearTS
 										param1.FileName = HomeForm.GetFilename(xChild)
 										param1.Location = "REAR"
-										param1.IsCreateTubeHoles = Children1.IsSelected
+										param1.IsCreateTubeHoles = OptionNode.IsSelected
 										obj.Create(param1)
 										' The rear tubesheet is placed at its own position
 										' distance.
@@ -83,13 +83,13 @@ Friend Class CBundleAsm
 							obj = Factory.GetBaffles2()
 							' Baffles are built only when selected and at least one baffle exists.
 							If xChild.IsSelected AndAlso gExchanger.baffles.num > 0 Then
-								Dim Children1 As CTreeNode
-								Children1 = xChild.GetTreeNodeByName("BAFFLESOPT")
-								If Not Children1 Is Nothing Then
+								Dim OptionNode As CTreeNode
+								OptionNode = xChild.GetTreeNodeByName("BAFFLESOPT")
+								If Not OptionNode Is Nothing Then
 									Dim param1 As New ParameterForCreate
 									param1.CApp = oInv
 									param1.FileName = HomeForm.GetFilename(xChild)
-									param1.IsCreateTubeHoles = Children1.IsSelected
+									param1.IsCreateTubeHoles = OptionNode.IsSelected
 									obj.Create(param1)
 									PartInfos.Add(HomeForm.GetFilename(xChild), _
 									xChild.Text, 0.0#, 0.0#, 0.0#, 0, "", "")
@@ -105,9 +105,9 @@ Friend Class CBundleAsm
 									obj.Create(param1)
 									' Example: tube distance 5 and front gasket recess 0.3 place
 									' the bundle at 4.7.
-									Dim AngleA As Double = gExchanger.Tubes.Dist - gExchanger.FrontTS.recessGaskID(0).tks
+									Dim BundleDist As Double = gExchanger.Tubes.Dist - gExchanger.FrontTS.recessGaskID(0).tks
 									PartInfos.Add(HomeForm.GetFilename(xChild), _
-												  xChild.Text, AngleA, 0.0#, 0.0#, 0, "", "")
+												  xChild.Text, BundleDist, 0.0#, 0.0#, 0, "", "")
 								End If
 							End If
 					End Select

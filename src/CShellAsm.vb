@@ -26,17 +26,17 @@ Friend Class CShellAsm
 
         Try
             myDrawing = CApp.UIForm
-            Dim ParameterForCreate As ParameterForCreate
+            Dim param1 As ParameterForCreate
             mShell = gExchanger.Shell
 
-            Dim IsaddleA, IEXPJA, ICYLA As IInventor
+            Dim SaddleCreator, ExpjCreator, CylinderCreator As IInventor
 
 
             ' These are fetched once and reused for every node, so each Create call runs on the
             ' same instance and overwrites its fields.
-            IsaddleA = GetSaddle2()
-            IEXPJA = GetExpj()
-            ICYLA = GetShellCylinder()
+            SaddleCreator = GetSaddle2()
+            ExpjCreator = GetExpj()
+            CylinderCreator = GetShellCylinder()
             For Each rNode In tvNode.Children
                 ' A failure in one node is caught and shown here so the remaining nodes are still
                 ' processed. Anything that node had not yet added to partInfos is left out of the
@@ -60,12 +60,12 @@ Friend Class CShellAsm
                         ' CSaddle2 reads for the same ID.
                         Case ("SADDLE1")
                             If rNode.IsSelected Then
-                                ParameterForCreate = New ParameterForCreate
-                                ParameterForCreate.CApp = CApp
-                                ParameterForCreate.Obj = mShell.Saddle
-                                ParameterForCreate.FileName = myDrawing.GetFilename(rNode)
-                                ParameterForCreate.ID = 1
-                                IsaddleA.Create(ParameterForCreate)
+                                param1 = New ParameterForCreate
+                                param1.CApp = CApp
+                                param1.Obj = mShell.Saddle
+                                param1.FileName = myDrawing.GetFilename(rNode)
+                                param1.ID = 1
+                                SaddleCreator.Create(param1)
 
                             End If
                             ' Saddle 1 is placed with 180 instead of 0 unless the saddle is
@@ -79,24 +79,24 @@ Friend Class CShellAsm
                         Case "SADDLE2"
 
                             If rNode.IsSelected Then
-                                ParameterForCreate = New ParameterForCreate
-                                ParameterForCreate.CApp = CApp
-                                ParameterForCreate.Obj = mShell.Saddle
-                                ParameterForCreate.FileName = myDrawing.GetFilename(rNode)
-                                ParameterForCreate.ID = 2
-                                IsaddleA.Create(ParameterForCreate)
+                                param1 = New ParameterForCreate
+                                param1.CApp = CApp
+                                param1.Obj = mShell.Saddle
+                                param1.FileName = myDrawing.GetFilename(rNode)
+                                param1.ID = 2
+                                SaddleCreator.Create(param1)
 
                             End If
                             partInfos.Add(myDrawing.GetFilename(rNode), rNode.Text, mShell.Saddle.Posi(1).Dist, mShell.Saddle.Posi(1).YOff, 0, 0, "", "")
                         Case "SADDLE3"
 
                             If rNode.IsSelected Then
-                                ParameterForCreate = New ParameterForCreate
-                                ParameterForCreate.CApp = CApp
-                                ParameterForCreate.Obj = mShell.Saddle
-                                ParameterForCreate.FileName = myDrawing.GetFilename(rNode)
-                                ParameterForCreate.ID = 3
-                                IsaddleA.Create(ParameterForCreate)
+                                param1 = New ParameterForCreate
+                                param1.CApp = CApp
+                                param1.Obj = mShell.Saddle
+                                param1.FileName = myDrawing.GetFilename(rNode)
+                                param1.ID = 3
+                                SaddleCreator.Create(param1)
 
 
                             End If
@@ -104,21 +104,21 @@ Friend Class CShellAsm
 
                         Case "SADDLE4"
                             If rNode.IsSelected Then
-                                ParameterForCreate = New ParameterForCreate
-                                ParameterForCreate.CApp = CApp
-                                ParameterForCreate.Obj = mShell.Saddle
-                                ParameterForCreate.FileName = myDrawing.GetFilename(rNode)
-                                ParameterForCreate.ID = 4
-                                IsaddleA.Create(ParameterForCreate)
+                                param1 = New ParameterForCreate
+                                param1.CApp = CApp
+                                param1.Obj = mShell.Saddle
+                                param1.FileName = myDrawing.GetFilename(rNode)
+                                param1.ID = 4
+                                SaddleCreator.Create(param1)
                             End If
                             partInfos.Add(myDrawing.GetFilename(rNode), rNode.Text, mShell.Saddle.Posi(3).Dist, mShell.Saddle.Posi(3).YOff, 0, 0, "", "")
                         Case "EXPJ"
                             If rNode.IsSelected Then
-                                ParameterForCreate = New ParameterForCreate
-                                ParameterForCreate.CApp = CApp
-                                ParameterForCreate.Obj = mShell.Cylinder.Expj
-                                ParameterForCreate.FileName = myDrawing.GetFilename(rNode)
-                                IEXPJA.Create(ParameterForCreate)
+                                param1 = New ParameterForCreate
+                                param1.CApp = CApp
+                                param1.Obj = mShell.Cylinder.Expj
+                                param1.FileName = myDrawing.GetFilename(rNode)
+                                ExpjCreator.Create(param1)
                             End If
                             ' The joint file is first placed at the joint's own position.
                             partInfos.Add(myDrawing.GetFilename(rNode), rNode.Text, mShell.Cylinder.Expj.Posi.Dist, 0, 0, 0, "", "")
@@ -141,63 +141,63 @@ Friend Class CShellAsm
                                     Case "SHELLCYL1"
 
                                         If rNode.IsSelected Then
-                                            ParameterForCreate = New ParameterForCreate
-                                            ParameterForCreate.E_SHELLCYLINDERTYPE = eSHELLCYLINDERTYPE.SHELL_CYLINDER1
-                                            ParameterForCreate.CApp = param.CApp
-                                            ParameterForCreate.Obj = mShell.Cylinder
-                                            ParameterForCreate.FileName = myDrawing.GetFilename(rNode)
-                                            ICYLA.Create(ParameterForCreate)
+                                            param1 = New ParameterForCreate
+                                            param1.E_SHELLCYLINDERTYPE = eSHELLCYLINDERTYPE.SHELL_CYLINDER1
+                                            param1.CApp = param.CApp
+                                            param1.Obj = mShell.Cylinder
+                                            param1.FileName = myDrawing.GetFilename(rNode)
+                                            CylinderCreator.Create(param1)
                                         End If
                                         partInfos.Add(myDrawing.GetFilename(rNode), rNode.Text, mShell.Cylinder.Cylinder1.Posi.Dist, 0, 0, 0, "", "")
                                     Case "SHELLCYL2"
                                         If rNode.IsSelected Then
-                                            ParameterForCreate = New ParameterForCreate
-                                            ParameterForCreate.E_SHELLCYLINDERTYPE = eSHELLCYLINDERTYPE.SHELL_CYLINDER2
-                                            ParameterForCreate.CApp = param.CApp
-                                            ParameterForCreate.Obj = mShell.Cylinder
-                                            ParameterForCreate.FileName = myDrawing.GetFilename(rNode)
-                                            ICYLA.Create(ParameterForCreate)
+                                            param1 = New ParameterForCreate
+                                            param1.E_SHELLCYLINDERTYPE = eSHELLCYLINDERTYPE.SHELL_CYLINDER2
+                                            param1.CApp = param.CApp
+                                            param1.Obj = mShell.Cylinder
+                                            param1.FileName = myDrawing.GetFilename(rNode)
+                                            CylinderCreator.Create(param1)
                                         End If
                                         partInfos.Add(myDrawing.GetFilename(rNode), rNode.Text, mShell.Cylinder.Cylinder2.Posi.Dist, 0, 0, 0, "", "")
                                     Case "SHELLRED1"
                                         If rNode.IsSelected Then
-                                            ParameterForCreate = New ParameterForCreate
-                                            ParameterForCreate.E_SHELLCYLINDERTYPE = eSHELLCYLINDERTYPE.SHELL_REDUCER1
-                                            ParameterForCreate.CApp = param.CApp
-                                            ParameterForCreate.Obj = mShell.Cylinder
-                                            ParameterForCreate.FileName = myDrawing.GetFilename(rNode)
-                                            ICYLA.Create(ParameterForCreate)
+                                            param1 = New ParameterForCreate
+                                            param1.E_SHELLCYLINDERTYPE = eSHELLCYLINDERTYPE.SHELL_REDUCER1
+                                            param1.CApp = param.CApp
+                                            param1.Obj = mShell.Cylinder
+                                            param1.FileName = myDrawing.GetFilename(rNode)
+                                            CylinderCreator.Create(param1)
                                         End If
 
                                         partInfos.Add(myDrawing.GetFilename(rNode), rNode.Text, mShell.Cylinder.Reducer1.Posi.Dist, 0, 0, 0, "", "")
                                     Case "SHELLRED2"
                                         If rNode.IsSelected Then
-                                            ParameterForCreate = New ParameterForCreate
-                                            ParameterForCreate.E_SHELLCYLINDERTYPE = eSHELLCYLINDERTYPE.SHELL_REDUCER2
-                                            ParameterForCreate.CApp = param.CApp
-                                            ParameterForCreate.Obj = mShell.Cylinder
-                                            ParameterForCreate.FileName = myDrawing.GetFilename(rNode)
-                                            ICYLA.Create(ParameterForCreate)
+                                            param1 = New ParameterForCreate
+                                            param1.E_SHELLCYLINDERTYPE = eSHELLCYLINDERTYPE.SHELL_REDUCER2
+                                            param1.CApp = param.CApp
+                                            param1.Obj = mShell.Cylinder
+                                            param1.FileName = myDrawing.GetFilename(rNode)
+                                            CylinderCreator.Create(param1)
                                         End If
                                         partInfos.Add(myDrawing.GetFilename(rNode), rNode.Text, mShell.Cylinder.Reducer2.Posi.Dist, 0, 0, 0, "", "")
                                     Case "SHELLKET"
                                         If rNode.IsSelected Then
-                                            ParameterForCreate = New ParameterForCreate
-                                            ParameterForCreate.E_SHELLCYLINDERTYPE = eSHELLCYLINDERTYPE.SHELL_KETTLE
-                                            ParameterForCreate.CApp = param.CApp
-                                            ParameterForCreate.Obj = mShell.Cylinder
-                                            ParameterForCreate.FileName = myDrawing.GetFilename(rNode)
-                                            ICYLA.Create(ParameterForCreate)
+                                            param1 = New ParameterForCreate
+                                            param1.E_SHELLCYLINDERTYPE = eSHELLCYLINDERTYPE.SHELL_KETTLE
+                                            param1.CApp = param.CApp
+                                            param1.Obj = mShell.Cylinder
+                                            param1.FileName = myDrawing.GetFilename(rNode)
+                                            CylinderCreator.Create(param1)
                                         End If
                                         partInfos.Add(myDrawing.GetFilename(rNode), rNode.Text, mShell.Cylinder.Kettle.Posi.Dist, mShell.Cylinder.Kettle.Posi.YOff, 0, 0, "", "")
                                     Case "SHELLOUTER"
                                         If rNode.IsSelected Then
-                                            ParameterForCreate = New ParameterForCreate
-                                            ParameterForCreate.E_SHELLCYLINDERTYPE = eSHELLCYLINDERTYPE.SHELL_EXPJOUTER
-                                            ParameterForCreate.CApp = param.CApp
-                                            ParameterForCreate.Obj = mShell.Cylinder
-                                            ParameterForCreate.FileName = myDrawing.GetFilename(rNode)
-                                            ICYLA.Create(ParameterForCreate)
+                                            param1 = New ParameterForCreate
+                                            param1.E_SHELLCYLINDERTYPE = eSHELLCYLINDERTYPE.SHELL_EXPJOUTER
+                                            param1.CApp = param.CApp
+                                            param1.Obj = mShell.Cylinder
+                                            param1.FileName = myDrawing.GetFilename(rNode)
+                                            CylinderCreator.Create(param1)
                                         End If
                                         partInfos.Add(myDrawing.GetFilename(rNode), rNode.Text, mShell.Cylinder.Expj.OuterCylinder.Posi.Dist, 0, 0, 0, "", "")
 

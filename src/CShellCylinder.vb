@@ -14,32 +14,32 @@ Friend Class CShellCylinder
 
         Dim CApp As CApplication = param.CApp
         Dim Obj As Object = param.Obj
-        Dim CylInd As tagSHELLCYLINDER
+        Dim ShellCylinder As tagSHELLCYLINDER
         Dim ShellCylType As eSHELLCYLINDERTYPE
         Dim Filename As String
 
         If Obj Is Nothing Then
-            CylInd = New tagSHELLCYLINDER
+            ShellCylinder = New tagSHELLCYLINDER
         Else
-            CylInd = Obj
+            ShellCylinder = Obj
         End If
         ShellCylType = param.E_SHELLCYLINDERTYPE
         Filename = param.FileName
 
         Select Case ShellCylType
             Case eSHELLCYLINDERTYPE.SHELL_EXPJOUTER
-                mCylinder = CylInd.Expj.OuterCylinder
+                mCylinder = ShellCylinder.Expj.OuterCylinder
             Case eSHELLCYLINDERTYPE.SHELL_CYLINDER1
-                mCylinder = CylInd.Cylinder1
+                mCylinder = ShellCylinder.Cylinder1
             Case eSHELLCYLINDERTYPE.SHELL_CYLINDER2
-                mCylinder = CylInd.Cylinder2
+                mCylinder = ShellCylinder.Cylinder2
             Case eSHELLCYLINDERTYPE.SHELL_KETTLE
-                mCylinder = CylInd.Kettle
+                mCylinder = ShellCylinder.Kettle
             ' A reducer takes its own length and carries no nozzles.
             Case eSHELLCYLINDERTYPE.SHELL_REDUCER1
-                mCylinder = New tagCYLINDER With {.length = CylInd.Reducer1.length, .NozzNum = New Short(9) {}}
+                mCylinder = New tagCYLINDER With {.length = ShellCylinder.Reducer1.length, .NozzNum = New Short(9) {}}
             Case eSHELLCYLINDERTYPE.SHELL_REDUCER2
-                mCylinder = New tagCYLINDER With {.length = CylInd.Reducer2.length, .NozzNum = New Short(9) {}}
+                mCylinder = New tagCYLINDER With {.length = ShellCylinder.Reducer2.length, .NozzNum = New Short(9) {}}
         End Select
 
         ' A length of zero or less means the part is absent, so nothing is created or saved.
@@ -74,7 +74,7 @@ Friend Class CShellCylinder
             Case eSHELLCYLINDERTYPE.SHELL_REDUCER1
 
 
-                With CylInd.Reducer1
+                With ShellCylinder.Reducer1
                     SetModelParam("LargeOD", .KettleOD)
                     SetModelParam("SmallOD", .CylinderOD)
                     ' Parameter values are in radians, so 30 degrees becomes 0.5236.
@@ -84,7 +84,7 @@ Friend Class CShellCylinder
             Case eSHELLCYLINDERTYPE.SHELL_REDUCER2
 
 
-                With CylInd.Reducer2
+                With ShellCylinder.Reducer2
                     SetModelParam("LargeOD", .KettleOD)
                     SetModelParam("SmallOD", .CylinderOD)
                     mUserParams("Angle").Value = .Angle * DataType.PI / 180
@@ -112,7 +112,7 @@ Friend Class CShellCylinder
 
     Private Sub CreateNozzles(ByRef oDoc As Inventor.PartDocument)
         Dim iHoleOnCyl As IInventor
-        Dim ParameterForCreate As ParameterForCreate
+        Dim param As ParameterForCreate
 
         Dim NozzNum As Short
         iHoleOnCyl = GetHoleOnCylinder()
@@ -123,15 +123,15 @@ Friend Class CShellCylinder
             If NozzNum <= 0 Then Exit For
             ' Nozzle numbers are 1-based indexes into gExchanger.Nozzles.
             With gExchanger.Nozzles(NozzNum - 1)
-                ParameterForCreate = New ParameterForCreate
-                ParameterForCreate.InvPartDocument = oDoc
-                ParameterForCreate.Eccen = .Eccentricity
-                ParameterForCreate.Orienti = .Orient
-                ParameterForCreate.HoleDia = .ID
-                ParameterForCreate.Posi = .PosiOnCyl
-                ParameterForCreate.CylinderOD = .CylinderOD
-                ParameterForCreate.Rotation = .Posi.Rotation
-                iHoleOnCyl.Create(ParameterForCreate)
+                param = New ParameterForCreate
+                param.InvPartDocument = oDoc
+                param.Eccen = .Eccentricity
+                param.Orienti = .Orient
+                param.HoleDia = .ID
+                param.Posi = .PosiOnCyl
+                param.CylinderOD = .CylinderOD
+                param.Rotation = .Posi.Rotation
+                iHoleOnCyl.Create(param)
 
             End With
         Next

@@ -551,10 +551,10 @@ Friend Class CTubes : Implements IInventor
             oMatrix = oTG.CreateMatrix
             ' With num = 0 the tie-rod assembly is still saved empty, and Create adds it anyway.
             For i = 0 To .num - 1
-                dY = .Loc(i).x
-                dZ = .Loc(i).y
-                ' dY holds layout x and goes to model Z, matching the tube placement (0, y, x).
-                oMatrix.SetTranslation(oTG.CreateVector(dX, dZ, dY), False)
+                dZ = .Loc(i).x
+                dY = .Loc(i).y
+                ' Layout x goes to model Z, matching the tube placement (0, y, x).
+                oMatrix.SetTranslation(oTG.CreateVector(dX, dY, dZ), False)
                 oTRDefs.Add(sFileName, oMatrix)
             Next
         End With

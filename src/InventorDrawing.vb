@@ -546,7 +546,7 @@ Partial Public Class InventorDrawing
         Close()
     End Sub
 
-    Private Sub btnCancel_Click_1(sender As Object, e As RoutedEventArgs) Handles btnCancel.Click
+    Private Sub btnCancel_Click(sender As Object, e As RoutedEventArgs) Handles btnCancel.Click
         CloseCleanUp()
         ToggleButtonsOnRun(False)
     End Sub
@@ -555,7 +555,7 @@ Partial Public Class InventorDrawing
     ''' Closing the window also goes through CloseCleanUp, so closing during a run quits
     ''' Inventor. The clock stops with the window.
     ''' </summary>
-    Private Sub btnExit_Click_1(sender As Object, e As ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub InventorDrawing_Closing(sender As Object, e As ComponentModel.CancelEventArgs) Handles MyBase.Closing
         mTimer.Stop()
         CloseCleanUp()
     End Sub
@@ -609,7 +609,7 @@ Partial Public Class InventorDrawing
 
 #End Region
 
-    Private Sub btnCreate_Click1(sender As Object, e As RoutedEventArgs) Handles btnCreate.Click
+    Private Sub btnCreate_Click(sender As Object, e As RoutedEventArgs) Handles btnCreate.Click
 
         If CheckFileLocation() = False Then
             Return
@@ -619,11 +619,11 @@ Partial Public Class InventorDrawing
         twList.Focus()
         Call Me.SetStatusBar(0, "Launching Inventor, please wait...")
 
-        Dim mWorker As New BackgroundWorker
+        Dim launchWorker As New BackgroundWorker
         ' Inventor is launched on a separate worker so the dialog stays responsive. Any
         ' exception is swallowed and leaves InventorApp Nothing, and the completed handler
         ' reports that as a launch failure.
-        AddHandler mWorker.DoWork, Sub(dwsender, dwe)
+        AddHandler launchWorker.DoWork, Sub(dwsender, dwe)
                                        Try
                                            InventorApp = mInv.LaunchInventor
                                            If IsNothing(InventorApp) Then
@@ -635,9 +635,9 @@ Partial Public Class InventorDrawing
                                            'so that the app just exits gracefully
                                        End Try
                                    End Sub
-        ' Runs on the UI thread because mWorker was started from it, so controls can be used
+        ' Runs on the UI thread because launchWorker was started from it, so controls can be used
         ' here.
-        AddHandler mWorker.RunWorkerCompleted, Sub(rwsender, rwe)
+        AddHandler launchWorker.RunWorkerCompleted, Sub(rwsender, rwe)
                                                    ' A dialog closed while Inventor was launching
                                                    ' starts no run, and quits that Inventor.
                                                    If Not IsVisible Then
@@ -669,6 +669,6 @@ Partial Public Class InventorDrawing
 
 
                                                End Sub
-        mWorker.RunWorkerAsync()
+        launchWorker.RunWorkerAsync()
     End Sub
 End Class
