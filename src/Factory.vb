@@ -4,78 +4,62 @@
 ''' </summary>
 Public Class Factory
     Public Shared Function GetHeadAsm() As IInventor
-        Dim inv As IInventor = New CHeadAsm
-        Return inv
+        Return New CHeadAsm
     End Function
     Public Shared Function GetHeadCover() As IInventor
-        Dim inv As IInventor = New CHeadCover
-        Return inv
+        Return New CHeadCover
     End Function
     Public Shared Function GetShellCylinder() As IInventor
-        Dim inv As IInventor = New CShellCylinder
-        Return inv
+        Return New CShellCylinder
     End Function
     Public Shared Function GetShellAsm() As IInventor
-        Dim inv As IInventor = New CShellAsm
-        Return inv
+        Return New CShellAsm
     End Function
     Public Shared Function GetBundleAsm() As IInventor
-        Dim inv As IInventor = New CBundleAsm
-        Return inv
+        Return New CBundleAsm
     End Function
 
     Public Shared Function GetBoltsAndNuts() As IInventor
-        Dim inv As IInventor = New CBoltsAndNuts
-        Return inv
+        Return New CBoltsAndNuts
     End Function
 
     Public Shared Function GetBodyFlange2() As IInventor
-        Dim inv As IInventor = New CBodyFlange2
-        Return inv
+        Return New CBodyFlange2
     End Function
 
     Public Shared Function GetCylinder() As IInventor
-        Dim inv As IInventor = New CCylinder
-        Return inv
+        Return New CCylinder
     End Function
 
     Public Shared Function GetNozzle2() As IInventor
-        Dim inv As IInventor = New CNozzle2
-        Return inv
+        Return New CNozzle2
     End Function
 
     Public Shared Function GetBodyFlange() As IInventor
-        Dim inv As IInventor = New CBodyFlange
-        Return inv
+        Return New CBodyFlange
     End Function
 
     Public Shared Function GetSaddle2() As IInventor
-        Dim inv As IInventor = New CSaddle2
-        Return inv
+        Return New CSaddle2
     End Function
 
     Public Shared Function GetExpj() As IInventor
-        Dim inv As IInventor = New CExpj
-        Return inv
+        Return New CExpj
     End Function
     Public Shared Function GetHoleOnCylinder() As IInventor
-        Dim inv As IInventor = New CHoleOnCylinder
-        Return inv
+        Return New CHoleOnCylinder
     End Function
     ''' <summary>
     ''' The tubesheet builder keeps per-build state in its fields and in a Static disc counter,
     ''' which is why each call needs a fresh instance.
     ''' </summary>
     Public Shared Function GetTubesheet2() As IInventor
-        Dim inv As IInventor = New CTubesheet2
-        Return inv
+        Return New CTubesheet2
     End Function
     Public Shared Function GetTubes() As IInventor
-        Dim inv As IInventor = New CTubes
-        Return inv
+        Return New CTubes
     End Function
     Public Shared Function GetBaffles2() As IInventor
-        Dim inv As IInventor = New CBaffles2
-        Return inv
+        Return New CBaffles2
     End Function
 End Class
