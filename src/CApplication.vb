@@ -644,7 +644,7 @@ Public Class CApplication
         End If
     End Sub
 
-    Private Function BuildShellCoverNode(ByRef nodeEXASM As CTreeNode, ByRef SHCOvOffset As Double) As CTreeNode
+    Private Function BuildShellCoverNode(ByRef nodeEXASM As CTreeNode, ByRef SCOffset As Double) As CTreeNode
         Dim nod As New CTreeNode
         nod.Text = TITLE_SCASM
         nod.Title = TITLE_SCASM
@@ -652,13 +652,13 @@ Public Class CApplication
         nod.Name = "SCASM"
         nod.Image = New BitmapImage(New System.Uri("/EvreRix;component/Resources/ASM.bmp", System.UriKind.RelativeOrAbsolute))
         nodeEXASM.Children.Add(nod)
-        SHCOvOffset = gExchanger.ShellCover.TSFlange.recessDepth
+        SCOffset = gExchanger.ShellCover.TSFlange.recessDepth
         gExchanger.ShellCover.Posi.Dist = GetShellAndTSLength()
         gExchanger.ShellCover.Posi.Rotation = 0
         Return nod
     End Function
 
-    Private Sub BuildShellCoverNode(ByRef nodeSCASM As CTreeNode, ByRef PartLen As Double, ByRef SHCOvOffset As Double)
+    Private Sub BuildShellCoverNode(ByRef nodeSCASM As CTreeNode, ByRef PartLen As Double, ByRef SCOffset As Double)
         ' With a U rear the shell cover is a single cover at the assembly origin. Otherwise a
         ' flange, an optional cylinder and a cover follow in order.
         If gExchanger.RearHeadType = eREARHEADTYPE.TEMA_U_REAR Then
@@ -682,7 +682,7 @@ Public Class CApplication
                     nodFlange.Name = "SCTSFlange"
                     nodFlange.Image = New BitmapImage(New System.Uri("/EvreRix;component/Resources/BODYFLANGE.bmp", System.UriKind.RelativeOrAbsolute))
                     nodeSCASM.Children.Add(nodFlange)
-                    .Posi.Dist = 0 - SHCOvOffset
+                    .Posi.Dist = 0 - SCOffset
                     .Posi.Rotation = 0
                     PartLen = .ExtendedLength
                 End If
@@ -696,7 +696,7 @@ Public Class CApplication
                 nodCyl.Image = New BitmapImage(New System.Uri("/EvreRix;component/Resources/CYLINDER.bmp", System.UriKind.RelativeOrAbsolute))
                 nodeSCASM.Children.Add(nodCyl)
                 With gExchanger.ShellCover.Cylinder
-                    .Posi.Dist = PartLen - SHCOvOffset
+                    .Posi.Dist = PartLen - SCOffset
                     .Posi.Rotation = 0
                     PartLen = PartLen + .length
                 End With
@@ -710,9 +710,9 @@ Public Class CApplication
             nodeSCASM.Children.Add(nodSCCover)
             With gExchanger.ShellCover.Cover
                 If .Type = eHEADCOVERTYPE.COVER_BOLTED Then
-                    .Posi.Dist = PartLen - SHCOvOffset
+                    .Posi.Dist = PartLen - SCOffset
                 Else
-                    .Posi.Dist = PartLen - SHCOvOffset
+                    .Posi.Dist = PartLen - SCOffset
                 End If
                 .Posi.Rotation = 0
             End With
@@ -953,7 +953,7 @@ Public Class CApplication
         Dim FHOffset As Double
         Dim SHOffset As Double
         Dim RHOffset As Double
-        Dim SHCOvOffset As Double
+        Dim SCOffset As Double
 
         'Create EX  assembly node
         nodE = BuildEXASMNode()
@@ -993,8 +993,8 @@ Public Class CApplication
         End If
         If HasShellCover Then
             'build shell cover
-            nodSC = BuildShellCoverNode(nodE, SHCOvOffset)
-            BuildShellCoverNode(nodSC, PartLength, SHCOvOffset)
+            nodSC = BuildShellCoverNode(nodE, SCOffset)
+            BuildShellCoverNode(nodSC, PartLength, SCOffset)
         End If
         'build bundle details
         nodBD = BuildBDASMNode(nodE)
