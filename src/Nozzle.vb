@@ -364,7 +364,6 @@ Public Class CPartInfo
     Private mvarIndex As Short
     Private mvarYOff As Double
 
-#Disable Warning BC42105 ' Function doesn't return a value on all code paths
     Public Property YOff() As Double
         Get
             YOff = mvarYOff
@@ -373,8 +372,6 @@ Public Class CPartInfo
             mvarYOff = value
         End Set
     End Property
-#Enable Warning BC42105 ' Function doesn't return a value on all code paths
-#Disable Warning BC42105 ' Function doesn't return a value on all code paths
     Friend Property Index() As Short
         Get
             Index = mvarIndex
@@ -383,8 +380,6 @@ Public Class CPartInfo
             mvarIndex = value
         End Set
     End Property
-#Enable Warning BC42105 ' Function doesn't return a value on all code paths
-#Disable Warning BC42105 ' Function doesn't return a value on all code paths
     Friend Property PartKey() As String
         Get
 
@@ -395,8 +390,6 @@ Public Class CPartInfo
             mPartKey = Value
         End Set
     End Property
-#Enable Warning BC42105 ' Function doesn't return a value on all code paths
-#Disable Warning BC42105 ' Function doesn't return a value on all code paths
     Friend Property PartText() As String
         Get
             PartText = mPartText
@@ -406,8 +399,6 @@ Public Class CPartInfo
             mPartText = Value
         End Set
     End Property
-#Enable Warning BC42105 ' Function doesn't return a value on all code paths
-#Disable Warning BC42105 ' Function doesn't return a value on all code paths
     Friend Property PartFilename() As String
         Get
             PartFilename = mPartFilename
@@ -417,8 +408,6 @@ Public Class CPartInfo
             mPartFilename = Value
         End Set
     End Property
-#Enable Warning BC42105 ' Function doesn't return a value on all code paths
-#Disable Warning BC42105 ' Function doesn't return a value on all code paths
     Friend Property XOff() As Double
         Get
             XOff = mOffset
@@ -428,8 +417,6 @@ Public Class CPartInfo
             mOffset = Value
         End Set
     End Property
-#Enable Warning BC42105 ' Function doesn't return a value on all code paths
-#Disable Warning BC42105 ' Function doesn't return a value on all code paths
     Friend Property Rotation() As Double
         Get
             Rotation = mRotation
@@ -439,7 +426,6 @@ Public Class CPartInfo
             mRotation = Value
         End Set
     End Property
-#Enable Warning BC42105 ' Function doesn't return a value on all code paths
 
 End Class
 
@@ -455,7 +441,6 @@ Public Class CPartInfos
     Private ReadOnly mCol As System.Collections.Generic.IList(Of CPartInfo) = New System.Collections.Generic.List(Of CPartInfo)
     Private ReadOnly mColKey As System.Collections.Generic.IList(Of String) = New System.Collections.Generic.List(Of String)
 
-#Disable Warning BC42105 ' Function doesn't return a value on all code paths
     ''' <summary>
     ''' Always appends and never checks for a duplicate sKey. The sKey is kept only in mColKey, and
     ''' PartKey is stored on the part itself.
@@ -549,6 +534,5 @@ Public Class CPartInfos
 
     End Sub
 
-#Enable Warning BC42105 ' Function doesn't return a value on all code paths
 
 End Class
