@@ -624,51 +624,51 @@ Partial Public Class InventorDrawing
         ' exception is swallowed and leaves InventorApp Nothing, and the completed handler
         ' reports that as a launch failure.
         AddHandler launchWorker.DoWork, Sub(dwsender, dwe)
-                                       Try
-                                           InventorApp = mInv.LaunchInventor
-                                           If IsNothing(InventorApp) Then
-                                               btnCreate.IsEnabled = True
-                                               Call Me.SetStatusBar(0, "")
-                                               Cursor = Cursors.Arrow
-                                           End If
-                                       Catch ex As Exception
-                                           'so that the app just exits gracefully
-                                       End Try
-                                   End Sub
+                                            Try
+                                                InventorApp = mInv.LaunchInventor
+                                                If IsNothing(InventorApp) Then
+                                                    btnCreate.IsEnabled = True
+                                                    Call Me.SetStatusBar(0, "")
+                                                    Cursor = Cursors.Arrow
+                                                End If
+                                            Catch ex As Exception
+                                                'so that the app just exits gracefully
+                                            End Try
+                                        End Sub
         ' Runs on the UI thread because launchWorker was started from it, so controls can be used
         ' here.
         AddHandler launchWorker.RunWorkerCompleted, Sub(rwsender, rwe)
-                                                   ' A dialog closed while Inventor was launching
-                                                   ' starts no run, and quits that Inventor.
-                                                   If Not IsVisible Then
-                                                       If Not IsNothing(InventorApp) Then InventorApp.Quit()
-                                                       Return
-                                                   End If
-                                                   If IsNothing(InventorApp) Then
-                                                       btnCreate.IsEnabled = True
-                                                       Call Me.SetStatusBar(0, "")
-                                                       Cursor = Cursors.Arrow
-                                                       MsgBox("Can not launch Inventor!", MsgBoxStyle.Critical) 'Doing it here, so that we can launch msgbox on the Right Form Thread
-                                                       Return
-                                                   End If
+                                                        ' A dialog closed while Inventor was launching
+                                                        ' starts no run, and quits that Inventor.
+                                                        If Not IsVisible Then
+                                                            If Not IsNothing(InventorApp) Then InventorApp.Quit()
+                                                            Return
+                                                        End If
+                                                        If IsNothing(InventorApp) Then
+                                                            btnCreate.IsEnabled = True
+                                                            Call Me.SetStatusBar(0, "")
+                                                            Cursor = Cursors.Arrow
+                                                            MsgBox("Can not launch Inventor!", MsgBoxStyle.Critical) 'Doing it here, so that we can launch msgbox on the Right Form Thread
+                                                            Return
+                                                        End If
 
-                                                   ' Inputs are locked and cancellation is enabled
-                                                   ' before the drawing run starts, so the prefix and
-                                                   ' folder cannot change while files are being named.
-                                                   Call Me.ToggleButtonsOnRun(True)
+                                                        ' Inputs are locked and cancellation is enabled
+                                                        ' before the drawing run starts, so the prefix and
+                                                        ' folder cannot change while files are being named.
+                                                        Call Me.ToggleButtonsOnRun(True)
 
-                                                   If twList.Items.Count > 0 Then
-                                                       Dim parent As CTreeNode = twList.Items(0)
-                                                       If Not parent Is Nothing Then
-                                                           parent.Toggle_AllCheckable(False)
-                                                       End If
-                                                   End If
+                                                        If twList.Items.Count > 0 Then
+                                                            Dim parent As CTreeNode = twList.Items(0)
+                                                            If Not parent Is Nothing Then
+                                                                parent.Toggle_AllCheckable(False)
+                                                            End If
+                                                        End If
 
-                                                   ' mBGWork starts only after Inventor has launched.
-                                                   mBGWork.RunWorkerAsync()
+                                                        ' mBGWork starts only after Inventor has launched.
+                                                        mBGWork.RunWorkerAsync()
 
 
-                                               End Sub
+                                                    End Sub
         launchWorker.RunWorkerAsync()
     End Sub
 End Class
