@@ -1644,10 +1644,10 @@ Public Class CApplication
         ' front head cylinder, the front cover and the rear head, in that order. Shell side
         ' letters restart at A.
         Dim ChrNum As Short = 65
-        Dim cChildnode As CTreeNode
+        Dim cFHnode As CTreeNode
         Dim cRHnode As CTreeNode
         Dim cSCnode As CTreeNode
-        Dim cnode As CTreeNode
+        Dim cSHnode As CTreeNode
         Dim inode As Short
         Dim NozzNum As Short
         Dim pnode As CTreeNode
@@ -1658,7 +1658,7 @@ Public Class CApplication
             FindNozzle(gExchanger.FrontHead.Posi.Dist, _
             .Cylinder.length, .Cylinder.OD, .Cylinder.Posi.Dist, 0, .Cylinder.NozzNum)
 
-            cChildnode = node.GetTreeNodeByName("FHASM")
+            cFHnode = node.GetTreeNodeByName("FHASM")
             inode = 0
             ' At most 10 nozzles are read per part, and reading stops at the first entry <= 0.
             Do While inode <= 9
@@ -1672,7 +1672,7 @@ Public Class CApplication
                 pnode.Image = New BitmapImage(New System.Uri("/EvreRix;component/Resources/NOZZLE.bmp", System.UriKind.RelativeOrAbsolute))
                 pnode.IsSelected = False
 
-                cChildnode.Children.Add(pnode)
+                cFHnode.Children.Add(pnode)
                 ChrNum += 1
                 inode += 1
             Loop
@@ -1692,7 +1692,7 @@ Public Class CApplication
                 pnode.Name = "NOZZTS" & NozzNum.ToString
                 pnode.Image = New BitmapImage(New System.Uri("/EvreRix;component/Resources/NOZZLE.bmp", System.UriKind.RelativeOrAbsolute))
                 pnode.IsSelected = False
-                cChildnode.Children.Add(pnode)
+                cFHnode.Children.Add(pnode)
                 ChrNum += 1
                 inode += 1
             Loop
@@ -1772,7 +1772,7 @@ Public Class CApplication
                 Loop
             End With
         End If
-        cnode = node.GetTreeNodeByName("SHASM")
+        cSHnode = node.GetTreeNodeByName("SHASM")
 
         With gExchanger.Shell.Cylinder.Cylinder1
             FindNozzle(gExchanger.Shell.Posi.Dist, _
@@ -1790,7 +1790,7 @@ Public Class CApplication
                 pnode.Name = "NOZZSS" & NozzNum.ToString
                 pnode.Image = New BitmapImage(New System.Uri("/EvreRix;component/Resources/NOZZLE.bmp", System.UriKind.RelativeOrAbsolute))
                 pnode.IsSelected = False
-                cnode.Children.Add(pnode)
+                cSHnode.Children.Add(pnode)
                 ChrNum += 1
                 inode += 1
             Loop
@@ -1814,7 +1814,7 @@ Public Class CApplication
                         pnode.Name = "NOZZSS" & NozzNum.ToString
                         pnode.Image = New BitmapImage(New System.Uri("/EvreRix;component/Resources/NOZZLE.bmp", System.UriKind.RelativeOrAbsolute))
                         pnode.IsSelected = False
-                        cnode.Children.Add(pnode)
+                        cSHnode.Children.Add(pnode)
                         ChrNum += 1
                         With gExchanger.Nozzles(NozzNum - 1)
                             If .Orient = 270 Then
@@ -1856,7 +1856,7 @@ Public Class CApplication
                     pnode.Name = "NOZZSS" & NozzNum.ToString
                     pnode.Image = New BitmapImage(New System.Uri("/EvreRix;component/Resources/NOZZLE.bmp", System.UriKind.RelativeOrAbsolute))
                     pnode.IsSelected = False
-                    cnode.Children.Add(pnode)
+                    cSHnode.Children.Add(pnode)
                     ChrNum += 1
                     inode += 1
                 Loop
@@ -1878,7 +1878,7 @@ Public Class CApplication
                     pnode.Name = "NOZZSS" & NozzNum.ToString
                     pnode.Image = New BitmapImage(New System.Uri("/EvreRix;component/Resources/NOZZLE.bmp", System.UriKind.RelativeOrAbsolute))
                     pnode.IsSelected = False
-                    cnode.Children.Add(pnode)
+                    cSHnode.Children.Add(pnode)
                     ChrNum += 1
                     inode += 1
                 Loop
@@ -1897,7 +1897,7 @@ Public Class CApplication
         Dim inz As Integer
         Dim ioall As Short
         Dim ncurrdist As Double
-        Dim lnumnoz As Boolean
+        Dim IsOnPart As Boolean
         Dim estartdist As Double = 0
         ioall = 0
 
@@ -1905,7 +1905,7 @@ Public Class CApplication
         ' of each match in scan order, starting at element 0.
         For inz = 0 To 14
             ncurrdist = gExchanger.Nozzles(inz).Dist
-            lnumnoz = False
+            IsOnPart = False
             ' Only nozzles with HeadLoc 0 sit on a cylinder; head nozzles are placed by
             ' FindNozzleinCovers.
             If gExchanger.Nozzles(inz).HeadLoc = 0 Then 'attach on cylinder
@@ -1915,16 +1915,16 @@ Public Class CApplication
                 If FromDist < 0 Then
                     estartdist = FromDist - XOff
                     If ncurrdist < 0 And ncurrdist > estartdist - length Then
-                        lnumnoz = True
+                        IsOnPart = True
                     End If
                 Else 'rear shell
                     estartdist = FromDist + XOff
                     If ncurrdist > estartdist And ncurrdist < estartdist + length Then
-                        lnumnoz = True
+                        IsOnPart = True
                     End If
                 End If
             End If
-            If lnumnoz Then
+            If IsOnPart Then
                 gExchanger.Nozzles(inz).CylinderOD = OD
                 ' PosiOnCyl is measured from the start of the part and Posi.Dist from the assembly
                 ' origin. E.g. Dist 50, estartdist 7 and FromDist 5 give 43 and 45.

@@ -6,7 +6,7 @@ Friend Class CHeadAsm
     Dim mHead As tagHEAD
     Friend Sub Create(ByRef param As ParameterForCreate) Implements IInventor.Create
         Dim frm As InventorDrawing
-        Dim CpartInfos As New CPartInfos
+        Dim PartInfos As New CPartInfos
         Dim i As Integer
 
         Dim cApp As CApplication = param.CApp
@@ -40,7 +40,7 @@ Friend Class CHeadAsm
                     ' name shorter than two characters throws, and that node is skipped.
                     Select Case node.Name.Substring(2)
                         Case "TSFlange"
-                            CreateModel.CreateFlangeSet(cApp, CpartInfos, node, mHead.TSFlange, 0)
+                            CreateModel.CreateFlangeSet(cApp, PartInfos, node, mHead.TSFlange, 0)
                         Case "Cylinder"
                             If node.IsSelected Then
                                 Dim param1 As ParameterForCreate = New ParameterForCreate()
@@ -54,9 +54,9 @@ Friend Class CHeadAsm
 
                             ' The part is listed even when the node is not selected, so the
                             ' assembly also takes the file already saved under that name.
-                            CpartInfos.Add(frm.GetFilename(node), node.Text, mHead.Cylinder.Posi.Dist, 0, 0, 0, "", "")
+                            PartInfos.Add(frm.GetFilename(node), node.Text, mHead.Cylinder.Posi.Dist, 0, 0, 0, "", "")
                         Case "CoverFlange"
-                            CreateModel.CreateFlangeSet(cApp, CpartInfos, node, mHead.CoverFlange, 180)
+                            CreateModel.CreateFlangeSet(cApp, PartInfos, node, mHead.CoverFlange, 180)
                         Case "Cover"
                             If node.IsSelected Then
                                 Dim param1 As ParameterForCreate = New ParameterForCreate()
@@ -68,7 +68,7 @@ Friend Class CHeadAsm
                                 HeadCoverCreator.Create(param1)
                             End If
 
-                            CpartInfos.Add(frm.GetFilename(node), node.Text, mHead.Cover.Posi.Dist, mHead.Cover.Posi.YOff, 0, 0, "", "")
+                            PartInfos.Add(frm.GetFilename(node), node.Text, mHead.Cover.Posi.Dist, mHead.Cover.Posi.YOff, 0, 0, "", "")
                         Case "BackFlange"
                             If node.IsSelected Then
                                 Dim param1 As ParameterForCreate = New ParameterForCreate()
@@ -82,7 +82,7 @@ Friend Class CHeadAsm
 
                             ' The back flange is listed with 180 where the cylinder and cover have
                             ' 0. The cover flange set is also given 180.
-                            CpartInfos.Add(frm.GetFilename(node), node.Text, mHead.BackFlange.Posi.Dist, 0, 180, 0, "", "")
+                            PartInfos.Add(frm.GetFilename(node), node.Text, mHead.BackFlange.Posi.Dist, 0, 180, 0, "", "")
                         Case Else
                             If node.Name.Substring(0, 4) = "NOZZ" Then
                                 ' The name from its seventh character on is a 1-based nozzle
@@ -90,7 +90,7 @@ Friend Class CHeadAsm
                                 ' is skipped.
                                 i = Convert.ToInt32(node.Name.Substring(6))
                                 ' create nozzle
-                                CreateModel.CreateNozzleSet(cApp, CpartInfos, node, DataType.gExchanger.Nozzles(i - 1))
+                                CreateModel.CreateNozzleSet(cApp, PartInfos, node, DataType.gExchanger.Nozzles(i - 1))
                             End If
                     End Select
                 Catch ex As Exception
@@ -99,7 +99,7 @@ Friend Class CHeadAsm
                 End Try
             Next
             ' All collected parts go into the assembly in one call, after the loop.
-            cApp.InsertDocstoAssembly(tsubnode, CpartInfos)
+            cApp.InsertDocstoAssembly(tsubnode, PartInfos)
         Catch ex As Exception
             ' The original exception is kept as the inner exception.
             Throw New Exception("Encounter exception in CHeadAsm.Create function", ex)

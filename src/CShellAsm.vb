@@ -22,7 +22,6 @@ Friend Class CShellAsm
 
         Dim myDrawing As InventorDrawing
         Dim i As Integer
-        Dim ShellAsmName As String
 
         Try
             myDrawing = CApp.UIForm
@@ -132,8 +131,7 @@ Friend Class CShellAsm
                             ' A name shorter than five characters throws here, and the catch above
                             ' then skips the node.
                             If rNode.Name.Substring(0, 5) = "SHELL" Then
-                                ShellAsmName = rNode.Name
-                                Select Case ShellAsmName
+                                Select Case rNode.Name
 
                                     ' Each shell part receives the whole cylinder data. The type
                                     ' set here tells CShellCylinder which member to build and
